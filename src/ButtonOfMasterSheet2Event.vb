@@ -1,0 +1,1488 @@
+Imports System.Windows.Forms
+Imports NetOffice.ExcelApi
+Imports NetOffice.ExcelApi.Enums
+Partial Friend Class ButtonOfMasterSheet2Event
+    Private WithEvents MenuButton As System.Windows.Forms.Button
+    ''' <summary>
+    ''' The value must be a Button; CType throws InvalidCastException for any other control
+    ''' type.
+    ''' </summary>
+    Friend WriteOnly Property Control() As System.Windows.Forms.Control
+        Set(value As System.Windows.Forms.Control)
+            MenuButton = CType(value, System.Windows.Forms.Button)
+        End Set
+    End Property
+    ''' <summary>
+    ''' MenuButton_Click dispatches on this caption, so changing a button's text changes which
+    ''' action it runs.
+    ''' </summary>
+    Friend ReadOnly Property CAPNM() As String
+        Get
+            Return MenuButton.Text
+        End Get
+    End Property
+    ''' <summary>
+    ''' When CheckIfCellEdited returns True, the handler returns before the book is unprotected.
+    ''' A caption that matches none of the cases falls through, and the book is simply protected
+    ''' again.
+    ''' </summary>
+    Private Sub MenuButton_Click(sender As System.Object, e As System.EventArgs) Handles MenuButton.Click
+        If CheckIfCellEdited() Then
+            Exit Sub
+        End If
+        UnprotectMyBook()
+        With Me
+            Select Case .CAPNM
+                Case "マスター登録"
+                    .RegInitMaster_Click()
+                Case "マスター変更"
+                    .RegReplMaster_Click()
+                Case "キャンセル"
+                    .CancelReg_Click()
+                Case Else
+            End Select
+        End With
+        ProtectMyBook()
+    End Sub
+    ''' <summary>
+    ''' Registers a new master for a new fiscal year. The ledger is reset to a single opening
+    ''' row and the report cover is rebuilt from the replacement-master sheet. The new master is
+    ''' then copied in, the report sheets are rebuilt, and a year-named copy may be saved.
+    ''' Nothing happens unless TempConvert is True. It is set to False partway through, so a
+    ''' repeated click returns at the guard.
+    ''' </summary>
+    Private Sub RegInitMaster_Click()
+        If TempConvert = False Then
+            Exit Sub
+        End If
+        'メニュー閉じ
+        InstMenuCnvM.Close() : CnvMButtonEventCollection = Nothing
+        '高速化
+        StartSpeedup()
+        '年度更新処理（年度,決算,残高,伝票設定）
+        Dim e As Worksheet = CType(MyBook.Sheets(WshtAccount), Worksheet)
+        UnprotectSheet(WshtAccount)
+        Dim curYear, fisYear As Integer
+        Dim nRows As Integer
+        With e
+            ' Captured before FYearStDate is overwritten. It is compared with the new year at
+            ' the end to decide whether to save a copy.
+            curYear = Year(FYearStDate)
+            FYearStDate = NewFiscalYearProperty.StDate
+            fisYear = Year(FYearStDate)
+            ' C3 and D3 must be read here, before D3 is reset to 1 below. nRows drives the row
+            ' deletion further down.
+            AcctSt = CInt(.Range("C3").Value)
+            nRows = CInt(.Range("D3").Value)
+            .Range("A3").Value = FYearStDate
+            .Range("B3").Value = NewFiscalYearProperty.EdDate
+            .Cells(AcctSt, 18).Value = FYearStDate
+            ' The counters restart. D3 becomes 1 because only the first entry row survives.
+            ' The current deposit, payment and transfer slip numbers return to 0, and their
+            ' starting numbers come from NewFiscalYearProperty.
+            .Range("D3").Value = 1
+            .Range("E3").Value = NewFiscalYearProperty.SlipDep
+            .Range("F3").Value = 0
+            .Range("G3").Value = NewFiscalYearProperty.SlipPay
+            .Range("H3").Value = 0
+            .Range("I3").Value = NewFiscalYearProperty.SlipTrn
+            .Range("J3").Value = 0
+            ' The globals are reloaded from the cells just written, so they match the sheet.
+            ' AcctCur is 1 from here on.
+            AcctCur = CInt(.Range("D3").Value)
+            PaymentSlipSt = CInt(.Range("G3").Value)
+            PaymentSlipCur = CInt(.Range("H3").Value)
+            DepositSlipSt = CInt(.Range("E3").Value)
+            DepositSlipCur = CInt(.Range("F3").Value)
+            TransferSlipSt = CInt(.Range("I3").Value)
+            TransferSlipCur = CInt(.Range("J3").Value)
+            .Range("A6").Value = FYearStDate
+            .Cells(AcctSt, 2).Value = Month(FYearStDate) : .Cells(AcctSt, 3).Value = Day(FYearStDate)
+            .Cells(AcctSt, 8).Value = NewFiscalYearProperty.CFCash : .Cells(AcctSt, 9).Value = NewFiscalYearProperty.CFBank
+            ' The surviving opening row takes the code of AccountSpecial(0) and an empty
+            ' column 20.
+            .Cells(AcctSt, 19).Value = AccountSpecial(0).AcctCode : .Cells(AcctSt, 20).Value = ""
+            ' Keeps row AcctSt and deletes the rest. Example: AcctSt 10 and nRows 5 delete
+            ' rows 11 to 14. With nRows 1 the range would be rows 11 and 10 and would take the
+            ' opening row with it, hence the guard.
+            If nRows > 1 Then
+                .Range(.Rows(AcctSt + 1), .Rows(AcctSt + nRows - 1)).Delete()
+            End If
+        End With
+        ProtectSheet(WshtAccount)
+        '年度報告書
+        MakeReportCover(1)
+        '暫定マスター削除
+        UnprotectSheet(WshtReplaceMaster)
+        ' MakeReportCover above reads its lists from this sheet through GetDescription, so it
+        ' must run before the sheet is cleared here.
+        e = CType(MyBook.Sheets(WshtReplaceMaster), Worksheet)
+        With e
+            With CType(.Cells, Range)
+                .Clear()
+            End With
+            DeleteAllShapes(e, "All")
+            ' A very hidden sheet cannot be unhidden from Excel's own menus, only from code.
+            .Visible = XlSheetVisibility.xlSheetVeryHidden
+        End With
+        ProtectSheet(WshtReplaceMaster)
+        'マスター読込
+        e = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+        e.Activate()
+        'メニュー閉じ
+        InstMenuNewM.Close() : NewMButtonEventCollection = Nothing
+        '新マスターコピー（マスター登録）
+        TempConvert = False
+        ' ReplaceMaster copies the new master and calls InitData. MakeAnnualReport and
+        ' HideReportSettingSheets follow in that order, because the report builders copy from
+        ' the setting sheets that HideReportSettingSheets clears.
+        ReplaceMaster()
+        '暫定マスター削除
+        TempMaster = False
+        '年度報告書設定関連
+        MakeAnnualReport()
+        '年度報告書設定関連非表示
+        HideReportSettingSheets()
+        'シート調整
+        e = CType(MyBook.Sheets(WshtAccount), Worksheet)
+        e.Activate()
+        'メニュー表示
+        ShowOrHideMenuForm()
+        ' Entry rows below the opening row were deleted, so a window scrolled far down may
+        ' show nothing. If the top visible row lies beyond AcctSt plus one screen height, the
+        ' view scrolls back. Example: AcctSt 10 with 30 visible rows scrolls back when the top
+        ' row is past 39.
+        With MyApp.ActiveWindow
+            Dim nRow As Integer = .VisibleRange.Cells(1, 1).Row
+            If nRow > AcctSt + .VisibleRange.Rows.Count - 1 Then
+                .ScrollRow = AcctSt
+            End If
+        End With
+        e.Dispose()
+        EndSpeedup()
+        ' A copy is saved only when the calendar year of the fiscal start date has changed.
+        If curYear <> fisYear Then
+            Dim bookName As String = MyBook.Name
+            ' The prefix goes in front of the current book name, extension included. A name
+            ' that already carries a prefix gets a second one.
+            bookName = "【" & FYearStDate.ToString("yyyy年度") & "】" & bookName
+            MessageOut("マスターを登録しました。" & vbCrLf &
+                       "このデータを新規ファイル名=" & bookName & " として保存します。" & vbCrLf &
+                       "本ブックを閉じた後、必要であればファイル名を変更してください。", MessageBoxButtons.OK, "Confirm",
+                        MessageBoxIcon.Exclamation)
+            Dim filePath As String = MyBook.Path & "\"
+            ' With alerts off, SaveAs replaces an existing file of the same name without
+            ' asking. The saved file becomes the open book, so later saves go to it.
+            MyApp.DisplayAlerts = False
+            MyBook.SaveAs(filePath & bookName)
+            MyApp.DisplayAlerts = True
+        End If
+    End Sub
+    ''' <summary>
+    ''' Rebuilds the report cover from the three lists on the replacement-master sheet. iOpCode
+    ''' 1 reads the count from column 5 and the fields from column 2 onward; any other value
+    ''' reads the count from column 7 and the fields from column 8 onward. D2 gives the first
+    ''' row of list 1, and D3 the row above the income lines.
+    ''' </summary>
+    Private Sub MakeReportCover(ByVal iOpCode As Integer)
+        ' These sizes are placeholders; GetDescription ReDims all three arrays.
+        Dim nameArray1(,) As String = New String(2, 0) {}
+        Dim nArray1 As Integer
+        Dim nameArray2(,) As String = New String(2, 0) {}
+        Dim nArray2 As Integer
+        Dim nameArray3(,) As String = New String(2, 0) {}
+        Dim nArray3 As Integer
+        GetDescription(iOpCode, nameArray1, nArray1, nameArray2, nArray2, nameArray3, nArray3)
+        'Xlsx更新年度報告表紙
+        UnprotectSheet(RepReportCover)
+        Dim e As Worksheet = CType(MyBook.Sheets(RepReportCover), Worksheet)
+        With e
+            Dim curRows As Integer
+            Dim upNum As String
+            Dim sHead As String
+            Dim sDesc, sCode As String
+            Dim idx As Integer
+            Dim strTemp As String
+            strTemp = FYearStDate.ToString("yyyy")
+            CType(.Cells(1, 1), Range).Value = strTemp & "年度　会計報告書"
+            ' List 1 fills columns 6 and 7 from row D2 downward with fields 1 and 2 of each
+            ' entry.
+            curRows = CType(.Cells(2, 4), Range).Value
+            For i = 1 To nArray1
+                CType(.Cells(curRows + i - 1, 6), Range).Value = nameArray1(1, i - 1)
+                CType(.Cells(curRows + i - 1, 7), Range).Value = nameArray1(2, i - 1)
+            Next i
+            ' D5 still holds the advance-payment row written by the previous run, so A8:E down
+            ' to that row is the old body. A blank D5, or one below 8, clears row 8 only.
+            ' Example: D5 at 40 clears A8:E40.
+            curRows = 0
+            If CheckIfBlank(CType(.Cells(5, 4), Range).Value) = False Then
+                curRows = CType(.Cells(5, 4), Range).Value
+            End If
+            If curRows < 8 Then
+                curRows = 8
+            End If
+            .Range(.Cells(8, 1), .Cells(curRows, 5)).Clear()
+            upNum = "2-"
+            Dim n As Integer = 0
+            Dim dt As Integer = 0
+            curRows = CType(.Cells(3, 4), Range).Value
+            sDesc = ""
+            sCode = ""
+            ' Entries are grouped by field 0, and only consecutive equal values form one
+            ' group. The same text appearing again later opens a new numbered group. Each
+            ' group gets a row numbered 2-n. If field 1 is blank on the group's first entry,
+            ' that row is the item itself. Otherwise the row is a subtotal header, followed by
+            ' one row numbered 2-n-k per entry.
+            For idx = 1 To nArray2
+                sHead = nameArray2(1, idx - 1)
+                strTemp = nameArray2(0, idx - 1)
+                If strTemp <> sDesc Then
+                    dt = 0
+                    sDesc = strTemp
+                    curRows = curRows + 1
+                    n = n + 1
+                    ' The group number is turned into text by implicit conversion.
+                    strTemp = n
+                    sCode = upNum & strTemp
+                    With CType(.Cells(curRows, 1), Range)
+                        .Value = sCode & " " & sDesc
+                        .Font.Size = 12
+                        .IndentLevel = 1
+                        .ShrinkToFit = True
+                        .Borders.LineStyle = XlLineStyle.xlContinuous
+                        .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
+                    End With
+                    With CType(.Cells(curRows, 2), Range)
+                        .Font.Size = 12
+                        .ShrinkToFit = True
+                        .Borders.LineStyle = XlLineStyle.xlContinuous
+                        .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
+                    End With
+                    If sHead = "" Then
+                        CType(.Cells(curRows, 2), Range).Value = nameArray2(2, idx - 1)
+                        CType(.Cells(curRows, 4), Range).Value = ""
+                        CType(.Cells(curRows, 5), Range).Value = sDesc
+                        With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                            .Borders.LineStyle = XlLineStyle.xlContinuous
+                        End With
+                    Else
+                        CType(.Cells(curRows, 2), Range).Value = "左記項目の合計金額"
+                        'nameArray2(0,0..idx-1) perfect match count
+                        Dim nMatch As Integer = 1
+                        ' nMatch counts this entry plus the following consecutive ones with
+                        ' the same field 0, so column D points at the group's last detail row.
+                        ' Example: a header on row 20 with 3 entries puts details on rows 21
+                        ' to 23 and sets D20 to 23.
+                        If idx < nArray2 Then
+                            For j = idx + 1 To nArray2
+                                If nameArray2(0, j - 1) <> sDesc Then
+                                    Exit For
+                                End If
+                                nMatch = nMatch + 1
+                            Next j
+                        End If
+                        CType(.Cells(curRows, 4), Range).Value = curRows + nMatch
+                        CType(.Cells(curRows, 5), Range).Value = sDesc & "（全額）"
+                        With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                            .Borders.LineStyle = XlLineStyle.xlContinuous
+                        End With
+                        curRows = curRows + 1
+                        dt = dt + 1
+                        strTemp = dt
+                        strTemp = sCode & "-" & strTemp
+                        With CType(.Cells(curRows, 1), Range)
+                            .Value = strTemp & " " & sHead
+                            .Font.Size = 12
+                            .IndentLevel = 2
+                            .ShrinkToFit = True
+                            .Borders.LineStyle = XlLineStyle.xlContinuous
+                            .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
+                        End With
+                        With CType(.Cells(curRows, 2), Range)
+                            .Value = nameArray2(2, idx - 1)
+                            .Font.Size = 12
+                            .ShrinkToFit = True
+                            .Borders.LineStyle = XlLineStyle.xlContinuous
+                            .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
+                        End With
+                        CType(.Cells(curRows, 4), Range).Value = ""
+                        CType(.Cells(curRows, 5), Range).Value = sDesc & sHead
+                        With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                            .Borders.LineStyle = XlLineStyle.xlContinuous
+                        End With
+                    End If
+                Else
+                    ' Same group: a further detail row with the next sub-number.
+                    curRows = curRows + 1
+                    dt = dt + 1
+                    strTemp = dt
+                    strTemp = sCode & "-" & strTemp
+                    With CType(.Cells(curRows, 1), Range)
+                        .Value = strTemp & " " & sHead
+                        .Font.Size = 12
+                        .IndentLevel = 2
+                        .ShrinkToFit = True
+                        .Borders.LineStyle = XlLineStyle.xlContinuous
+                        .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
+                    End With
+                    With CType(.Cells(curRows, 2), Range)
+                        .Value = nameArray2(2, idx - 1)
+                        .Font.Size = 12
+                        .ShrinkToFit = True
+                        .Borders.LineStyle = XlLineStyle.xlContinuous
+                        .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
+                    End With
+                    CType(.Cells(curRows, 4), Range).Value = ""
+                    CType(.Cells(curRows, 5), Range).Value = sDesc & sHead
+                    With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                        .Borders.LineStyle = XlLineStyle.xlContinuous
+                    End With
+                End If
+            Next idx
+            ' Section 3 continues on the running row and restarts the group numbers at 3-1.
+            upNum = "3-"
+            n = 0
+            dt = 0
+            curRows = curRows + 1
+            With CType(.Cells(curRows, 1), Range)
+                .Value = "3 支出"
+                .Font.Size = 14
+                .Font.Bold = True
+                .ShrinkToFit = True
+                .Borders.LineStyle = XlLineStyle.xlContinuous
+                .Borders(XlBordersIndex.xlEdgeTop).Weight = XlBorderWeight.xlMedium
+                .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
+            End With
+            With CType(.Cells(curRows, 2), Range)
+                .Value = "全支出金額"
+                .Font.Size = 12
+                .ShrinkToFit = True
+                .Borders.LineStyle = XlLineStyle.xlContinuous
+                .Borders(XlBordersIndex.xlEdgeTop).Weight = XlBorderWeight.xlMedium
+                .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
+            End With
+            CType(.Cells(curRows, 4), Range).Value = ""
+            CType(.Cells(curRows, 5), Range).Value = "支出"
+            With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                .Borders.LineStyle = XlLineStyle.xlContinuous
+            End With
+            ' D4 records the expense header row.
+            CType(.Cells(4, 4), Range).Value = curRows   '支出はRows(4)
+            sDesc = ""
+            For idx = 1 To nArray3
+                sHead = nameArray3(1, idx - 1)
+                strTemp = nameArray3(0, idx - 1)
+                If strTemp <> sDesc Then
+                    dt = 0
+                    sDesc = strTemp
+                    curRows = curRows + 1
+                    n = n + 1
+                    strTemp = n
+                    sCode = upNum & strTemp
+                    With CType(.Cells(curRows, 1), Range)
+                        .Value = sCode & " " & sDesc
+                        .Font.Size = 12
+                        .IndentLevel = 1
+                        .ShrinkToFit = True
+                        .Borders.LineStyle = XlLineStyle.xlContinuous
+                        .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
+                    End With
+                    With CType(.Cells(curRows, 2), Range)
+                        .Font.Size = 12
+                        .ShrinkToFit = True
+                        .Borders.LineStyle = XlLineStyle.xlContinuous
+                        .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
+                    End With
+                    If sHead = "" Then
+                        CType(.Cells(curRows, 2), Range).Value = nameArray3(2, idx - 1)
+                        CType(.Cells(curRows, 4), Range).Value = ""
+                        CType(.Cells(curRows, 5), Range).Value = sDesc
+                        With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                            .Borders.LineStyle = XlLineStyle.xlContinuous
+                        End With
+                    Else
+                        CType(.Cells(curRows, 2), Range).Value = "左記項目の合計金額"
+                        Dim nMatch As Integer = 1
+                        If idx < nArray3 Then
+                            For j = idx + 1 To nArray3
+                                If nameArray3(0, j - 1) <> sDesc Then
+                                    Exit For
+                                End If
+                                nMatch = nMatch + 1
+                            Next j
+                        End If
+                        CType(.Cells(curRows, 4), Range).Value = curRows + nMatch
+                        CType(.Cells(curRows, 5), Range).Value = sDesc & "（全額）"
+                        With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                            .Borders.LineStyle = XlLineStyle.xlContinuous
+                        End With
+                        curRows = curRows + 1
+                        dt = dt + 1
+                        strTemp = dt
+                        strTemp = sCode & "-" & strTemp
+                        With CType(.Cells(curRows, 1), Range)
+                            .Value = strTemp & " " & sHead
+                            .Font.Size = 12
+                            .IndentLevel = 2
+                            .ShrinkToFit = True
+                            .Borders.LineStyle = XlLineStyle.xlContinuous
+                            .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
+                        End With
+                        With CType(.Cells(curRows, 2), Range)
+                            .Value = nameArray3(2, idx - 1)
+                            .Font.Size = 12
+                            .ShrinkToFit = True
+                            .Borders.LineStyle = XlLineStyle.xlContinuous
+                            .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
+                        End With
+                        CType(.Cells(curRows, 4), Range).Value = ""
+                        CType(.Cells(curRows, 5), Range).Value = sDesc & sHead
+                        With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                            .Borders.LineStyle = XlLineStyle.xlContinuous
+                        End With
+                    End If
+                Else
+                    curRows = curRows + 1
+                    dt = dt + 1
+                    strTemp = dt
+                    strTemp = sCode & "-" & strTemp
+                    With CType(.Cells(curRows, 1), Range)
+                        .Value = strTemp & " " & sHead
+                        .Font.Size = 12
+                        .IndentLevel = 2
+                        .ShrinkToFit = True
+                        .Borders.LineStyle = XlLineStyle.xlContinuous
+                        .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
+                    End With
+                    With CType(.Cells(curRows, 2), Range)
+                        .Value = nameArray3(2, idx - 1)
+                        .Font.Size = 12
+                        .ShrinkToFit = True
+                        .Borders.LineStyle = XlLineStyle.xlContinuous
+                        .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
+                    End With
+                    CType(.Cells(curRows, 4), Range).Value = ""
+                    CType(.Cells(curRows, 5), Range).Value = sDesc & sHead
+                    With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                        .Borders.LineStyle = XlLineStyle.xlContinuous
+                    End With
+                End If
+            Next idx
+            curRows = curRows + 1
+            '仮払いの収支
+            With CType(.Cells(curRows, 1), Range)
+                .Value = "4 仮払い"
+                .Font.Size = 14
+                .Font.Bold = True
+                .ShrinkToFit = True
+                .Borders.LineStyle = XlLineStyle.xlContinuous
+                .Borders(XlBordersIndex.xlEdgeTop).Weight = XlBorderWeight.xlMedium
+                .Borders(XlBordersIndex.xlEdgeBottom).Weight = XlBorderWeight.xlMedium
+                .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
+            End With
+            With CType(.Cells(curRows, 2), Range)
+                .Value = "仮払いの収支［決算時には収支合計がゼロ（仕掛かりナシ）となるよう管理する］"
+                .Font.Size = 12
+                .ShrinkToFit = True
+                .Borders.LineStyle = XlLineStyle.xlContinuous
+                .Borders(XlBordersIndex.xlEdgeTop).Weight = XlBorderWeight.xlMedium
+                .Borders(XlBordersIndex.xlEdgeBottom).Weight = XlBorderWeight.xlMedium
+                .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
+            End With
+            ' The next run's clear reaches down to the row stored here.
+            CType(.Cells(5, 4), Range).Value = curRows   '仮払いの収支はRows(5)
+            CType(.Cells(curRows, 5), Range).Value = "仮払いの収支"
+            With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                .Borders.LineStyle = XlLineStyle.xlContinuous
+            End With
+            '数値書式設定
+            With .Range(CType(.Cells(3, 1), Range), CType(.Cells(curRows, 2), Range))
+                ' NumberFormatLocal takes the format in the locale's own syntax. It applies to
+                ' columns A and B from row 3 down to the last row.
+                .NumberFormatLocal = "_ * #,##0_ ;_ * -#,##0_ ;_ * ""-""_ ;_ @_ "
+            End With
+        End With
+        ProtectSheet(RepReportCover)
+        e.Dispose()
+    End Sub
+    ''' <summary>
+    ''' Reads three consecutive lists from the replacement-master sheet. Each list has its count
+    ''' in column iCol of row curRow1, a header row that is skipped, then one row per entry from
+    ''' curRow1 + 2. Fields 0, 1 and 2 come from columns iColDesc, iColDesc + 1 and iColDesc +
+    ''' 3. The next count row is curRow1 + count + 2. Example: a count of 4 on row 6 gives
+    ''' entries on rows 8 to 11 and the next count on row 12.
+    ''' </summary>
+    Private Sub GetDescription(ByRef iOpCode As Integer, ByRef nameArray1(,) As String, ByRef nArray1 As Integer,
+                               ByRef nameArray2(,) As String, ByRef nArray2 As Integer, ByRef nameArray3(,) As String,
+                               ByRef nArray3 As Integer)
+        Dim iCol, iColDesc As Integer
+        If iOpCode = 1 Then
+            iCol = 5 : iColDesc = 2
+        Else
+            iCol = 7 : iColDesc = 8
+        End If
+        Dim e As Worksheet = CType(MyBook.Sheets(WshtReplaceMaster), Worksheet)
+        With e
+            'nameArray1
+            Dim nicv, curRow1 As Integer
+            curRow1 = 6
+            nArray1 = CType(.Cells(curRow1, iCol), Range).Value
+            ' A count of 0 gives an empty second dimension, and the loop below does not run.
+            ReDim nameArray1(2, nArray1 - 1)
+            For nicv = 1 To nArray1
+                nameArray1(0, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc), Range).Value
+                nameArray1(1, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc + 1), Range).Value
+                nameArray1(2, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc + 3), Range).Value
+            Next nicv
+            'nameArray2
+            curRow1 = curRow1 + nArray1 + 2
+            nArray2 = CType(.Cells(curRow1, iCol), Range).Value
+            ReDim nameArray2(2, nArray2 - 1)
+            For nicv = 1 To nArray2
+                nameArray2(0, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc), Range).Value
+                nameArray2(1, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc + 1), Range).Value
+                nameArray2(2, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc + 3), Range).Value
+            Next nicv
+            'nameArray3
+            curRow1 = curRow1 + nArray2 + 2
+            nArray3 = CType(.Cells(curRow1, iCol), Range).Value
+            ReDim nameArray3(2, nArray3 - 1)
+            For nicv = 1 To nArray3
+                nameArray3(0, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc), Range).Value
+                nameArray3(1, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc + 1), Range).Value
+                nameArray3(2, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc + 3), Range).Value
+            Next nicv
+        End With
+        e.Dispose()
+    End Sub
+    ''' <summary>
+    ''' Copies the trimmed new master over the master sheet and freezes it to values, then
+    ''' clears and very-hides the new-master sheet.
+    ''' </summary>
+    Private Sub ReplaceMaster()
+        '暫定マスターをコピー(マスター更新)
+        UnprotectSheet(WshtNewMaster)
+        TrimMaster()
+        Dim e As Worksheet = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+        DeleteAllShapes(e, "All")
+        CopyCellsAll(WshtNewMaster, WshtMaster)
+        e = CType(MyBook.Sheets(WshtMaster), Worksheet)
+        With e
+            ' Formulas become constants, so the master no longer recalculates from anything
+            ' cleared afterwards.
+            With CType(.UsedRange, Range)
+                .Value = .Value
+            End With
+        End With
+        ProtectSheet(WshtMaster)
+        e = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+        With e
+            With CType(.Cells, Range)
+                ' Every cell is locked before the sheet is protected again.
+                .Clear() : .Locked = True
+            End With
+            .Visible = XlSheetVisibility.xlSheetVeryHidden
+        End With
+        ProtectSheet(WshtNewMaster)
+        e.Dispose()
+        '科目一覧表
+        If Not InstFormAcct.IsDisposed Then
+            InstFormAcct.Close() : InstFormAcct.Dispose()
+        End If
+        '収入コード一覧表
+        If Not InstFormReveCode.IsDisposed Then
+            InstFormReveCode.Close() : InstFormReveCode.Dispose()
+        End If
+        '支出コード一覧表
+        If Not InstFormExpeCode.IsDisposed Then
+            InstFormExpeCode.Close() : InstFormExpeCode.Dispose()
+        End If
+        '銀行コード一覧表
+        If Not InstFormBank.IsDisposed Then
+            InstFormBank.Close() : InstFormBank.Dispose()
+        End If
+        InitData()
+    End Sub
+    ''' <summary>
+    ''' Cuts the new-master sheet down to the size it needs. B9 is the column count. B5, B6 and
+    ''' B7 give the rows one above the column-1 group counts, and the largest count sets how
+    ''' many 3-column groups to keep, starting at column 2. Spare rows are removed from the
+    ''' lower block (bounded by B7 and B8) and then from the upper block (bounded by B6 and B7 -
+    ''' 1).
+    ''' </summary>
+    Private Sub TrimMaster()
+        '幅の狭い方の大きさにカットする
+        Dim e As Worksheet = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+        Dim nCol, nLastCol, nn1, nn2, nnX, nnY As Integer
+        Dim strTemp, strTemp2, str1, rep1, rep2, strFrom, strTo, colName As String
+        Dim r, nRow, nRowNext, nRowC, idx As Integer
+        With e
+            nCol = CInt(.Range("B9").Value)
+            nRow = CInt(.Range("B5").Value) + 1
+            nRowC = CInt(.Cells(nRow, 1).Value)
+            nRow = CInt(.Range("B6").Value) + 1
+            nnX = CInt(.Cells(nRow, 1).Value)
+            If nnX > nRowC Then
+                nRowC = nnX
+            End If
+            nRowNext = CInt(.Range("B7").Value) + 1
+            nnY = CInt(.Cells(nRowNext, 1).Value)
+            If nnY > nRowC Then
+                nRowC = nnY
+            End If
+            ' Three columns per group after column 1. Example: a largest count of 4 keeps
+            ' columns 1 to 13.
+            nLastCol = nRowC * 3 + 1
+            If nLastCol < nCol Then
+                ' After columns are deleted, the range ends in the column-1 count formulas are
+                ' rewritten as text, so '<old last column><row>)' becomes '<new last
+                ' column><row>)'.
+                .Range(.Columns(nLastCol + 1), .Columns(nCol)).Delete()
+                strTemp = CStr(nRow)
+                rep1 = IntToAlphabet(nCol) & strTemp & ")"
+                rep2 = IntToAlphabet(nLastCol) & strTemp & ")"
+                str1 = CStr(.Cells(nRow, 1).Formula)
+                .Cells(nRow, 1).Formula = Replace(str1, rep1, rep2, 1, -1, CompareMethod.Binary)
+                strTemp = CStr(nRowNext)
+                rep1 = IntToAlphabet(nCol) & strTemp & ")"
+                rep2 = IntToAlphabet(nLastCol) & strTemp & ")"
+                str1 = CStr(.Cells(nRowNext, 1).Formula)
+                .Cells(nRowNext, 1).Formula = Replace(str1, rep1, rep2, 1, -1, CompareMethod.Binary)
+            End If
+            ' nn1 is the largest item count among the lower block's groups, and at least 2.
+            ' Rows past nRowNext + nn1, down to B8, are spare.
+            nn1 = 2
+            For idx = 1 To nnY
+                If CInt(.Cells(nRowNext, 3 * idx - 1).Value) > nn1 Then
+                    nn1 = CInt(.Cells(nRowNext, 3 * idx - 1).Value)
+                End If
+            Next idx
+            nn2 = CInt(.Range("B8").Value)
+            ' The lower block is trimmed first so that its deletions cannot shift the upper
+            ' block's row numbers. The upper block's deletions afterwards shift the lower
+            ' block, and Excel moves those references itself.
+            If nn2 > (nRowNext + nn1) Then
+                .Range(.Rows(nRowNext + nn1 + 1), .Rows(nn2)).Delete()
+                ' Each group's formula is patched as text. The height argument '),old)'
+                ' becomes '),new)', and for each of the group's three columns '<col><old last
+                ' row>)' becomes '<col><new last row>)'. Example: nRowNext 50, nn1 6 and B8 80
+                ' delete rows 57 to 80, turn '),31)' into '),7)' and turn 'B80)' into 'B56)'.
+                strFrom = ")," & CStr(nn2 - nRowNext + 1) & ")"
+                strTo = ")," & CStr(nn1 + 1) & ")"
+                strTemp = CStr(nn2)
+                strTemp2 = CStr(nRowNext + nn1)
+                For idx = 2 To nCol Step 3
+                    str1 = CStr(.Cells(nRowNext, idx).Formula)
+                    str1 = Replace(str1, strFrom, strTo, 1, -1, CompareMethod.Binary)
+                    For r = 1 To 3
+                        colName = IntToAlphabet(idx + r - 1)
+                        rep1 = colName & strTemp & ")"
+                        rep2 = colName & strTemp2 & ")"
+                        str1 = Replace(str1, rep1, rep2, 1, -1, CompareMethod.Binary)
+                    Next r
+                    .Cells(nRowNext, idx).Formula = str1
+                Next idx
+            End If
+            .Range("B8").Calculate()
+            nn1 = 2
+            For idx = 1 To nnX
+                If CInt(.Cells(nRow, 3 * idx - 1).Value) > nn1 Then
+                    nn1 = CInt(.Cells(nRow, 3 * idx - 1).Value)
+                End If
+            Next idx
+            ' The upper block ends one row above the lower block's start held in B7.
+            nn2 = CInt(.Range("B7").Value) - 1
+            If nn2 > (nRow + nn1) Then
+                .Range(.Rows(nRow + nn1 + 1), .Rows(nn2)).Delete()
+                strFrom = ")," & CStr(nn2 - nRow + 1) & ")"
+                strTo = ")," & CStr(nn1 + 1) & ")"
+                strTemp = CStr(nn2)
+                strTemp2 = CStr(nRow + nn1)
+                For idx = 2 To nCol Step 3
+                    str1 = CStr(.Cells(nRow, idx).Formula)
+                    str1 = Replace(str1, strFrom, strTo, 1, -1, CompareMethod.Binary)
+                    For r = 1 To 3
+                        colName = IntToAlphabet(idx + r - 1)
+                        rep1 = colName & strTemp & ")"
+                        rep2 = colName & strTemp2 & ")"
+                        str1 = Replace(str1, rep1, rep2, 1, -1, CompareMethod.Binary)
+                    Next r
+                    .Cells(nRow, idx).Formula = str1
+                Next idx
+            End If
+            ' Recalculates the whole sheet so that counts and ranges match the trimmed layout
+            ' before ReplaceMaster copies it.
+            .Calculate()
+        End With
+        e.Dispose()
+    End Sub
+    ''' <summary>
+    ''' The carry-forward total comes from column 14 of the opening entry row.
+    ''' ArrangeActMonthlyRst runs first, because the other three builders write formulas against
+    ''' RepMonthlyAct and ArrangeRepMonthlyRst reads its E5.
+    ''' </summary>
+    Private Sub MakeAnnualReport()
+        Dim cumlFreward As Long
+        Dim e As Worksheet = CType(MyBook.Sheets(WshtAccount), Worksheet)
+        With e
+            '繰越金額
+            cumlFreward = CLng(CType(.Cells(AcctSt, 14), Range).Value)
+        End With
+        e.Dispose()
+        '年度報告書作成
+        ArrangeActMonthlyRst(cumlFreward)
+        ArrangeRepMonthlyRst(cumlFreward)
+        ArrangeRepInterimRst(cumlFreward)
+        ArrangeRepAnnualRst(cumlFreward)
+    End Sub
+    ''' <summary>
+    ''' Builds RepMonthlyAct from its setting sheet. Columns D to P of each result row are
+    ''' derived from column C or filled as totals.
+    ''' </summary>
+    Private Sub ArrangeActMonthlyRst(ByVal totalCarriedForward As Long)
+        Dim account3Cell As String
+        Dim account0Cell As String
+        Dim iRow, iCol As Integer
+        Dim strTemp, strTemp2 As String
+        CopyCellsAll(SetRepMonthlyAct, RepMonthlyAct)
+        Dim e As Worksheet = CType(MyBook.Sheets(RepMonthlyAct), Worksheet)
+        With e
+            CType(.Cells, Range).Font.Name = FontName
+            CType(.Range("E3"), Range).Value = FYearStDate
+            '配分繰越額
+            With CType(.Range("E5:P5"), Range)
+                .FormulaHidden = False
+                .Value = .Value
+                .FormulaHidden = True
+            End With
+            CType(.Range("F3:P3"), Range).ClearContents()
+            '月別集計
+            With CType(.Range("E12:P12"), Range)
+                .FormulaHidden = False
+                .Value = .Value
+                .FormulaHidden = True
+            End With
+            Dim endRow As Integer
+            Dim cRange As Range
+            MakeSheetFromTemplate(RepMonthlyAct, 16, endRow)
+            ' The carry-forward total goes into column C of the first result row, and its
+            ' column D mirrors it.
+            CType(.Cells(RstOrg + 1, 3), Range).Value = totalCarriedForward
+            For iRow = RstOrg + 1 To RedAft
+                strTemp = CStr(iRow)
+                If iRow = RstOrg + 1 Then
+                    'D20
+                    CType(.Cells(iRow, 4), Range).Formula = "=C" & strTemp
+                Else
+                    cRange = CType(.Cells(iRow, 3), Range)
+                    If cRange.HasFormula Then
+                        account3Cell = cRange.Formula
+                        ' Column C's formula is copied to D through P by replacing every
+                        ' capital C in its text with the target column letter. Example:
+                        ' '=C21+C22' becomes '=F21+F22' for column F. Any other capital C,
+                        ' such as in a function name like COUNT, is replaced too, so column C
+                        ' template formulas may use C only as a column letter.
+                        For iCol = 4 To 16
+                            strTemp2 = IntToAlphabet(iCol)
+                            CType(.Cells(iRow, iCol), Range).Formula = Replace(account3Cell, "C", strTemp2, 1, -1, CompareMethod.Binary)
+                        Next iCol
+                    Else
+                        ' A row without a formula in column C is an input row: column D totals
+                        ' E to P, and the monthly cells start empty.
+                        account3Cell = "=SUM(E" & strTemp & ":P" & strTemp & ")"
+                        CType(.Cells(iRow, 4), Range).Formula = account3Cell
+                        CType(.Range(CType(.Cells(iRow, 5), Range), CType(.Cells(iRow, 16), Range)), Range).Value = ""
+                    End If
+                End If
+            Next iRow
+            For iRow = EstAft + 1 To EedAft
+                strTemp = CStr(iRow)
+                cRange = CType(.Cells(iRow, 3), Range)
+                If cRange.HasFormula Then
+                    account3Cell = cRange.Formula
+                    For iCol = 4 To 16
+                        strTemp2 = IntToAlphabet(iCol)
+                        CType(.Cells(iRow, iCol), Range).Formula = Replace(account3Cell, "C", strTemp2, 1, -1, CompareMethod.Binary)
+                    Next iCol
+                Else
+                    account3Cell = "=SUM(E" & strTemp & ":P" & strTemp & ")"
+                    CType(.Cells(iRow, 4), Range).Formula = account3Cell
+                    CType(.Range(CType(.Cells(iRow, 5), Range), CType(.Cells(iRow, 16), Range)), Range).Value = ""
+                End If
+            Next iRow
+            ' The DifAft row always takes the column C formula, without checking for a plain
+            ' value.
+            account0Cell = CType(.Cells(DifAft, 3), Range).Formula
+            For iCol = 4 To 16
+                strTemp2 = IntToAlphabet(iCol)
+                CType(.Cells(DifAft, iCol), Range).Formula = Replace(account0Cell, "C", strTemp2, 1, -1, CompareMethod.Binary)
+            Next iCol
+        End With
+        ProtectSheet(RepMonthlyAct)
+        e.Dispose()
+    End Sub
+    ''' <summary>
+    ''' Builds RepMonthlyRst for one chosen month. In the row formulas, '+' stands for the row
+    ''' number. tranCumul picks, from that row on RepMonthlyAct, the column numbered in E3.
+    ''' tranCumF sums from column 5 (E) to that column. Example: row 25 with E3 at 8 gives the
+    ''' sum of E25:H25. Replace swaps every '+', so these templates must contain no other plus
+    ''' sign.
+    ''' </summary>
+    Private Sub ArrangeRepMonthlyRst(ByVal totalCarriedForward As Long)
+        '前処理
+        '年度報告書（集計）完成
+        Dim fundCF As String = "=" & RepMonthlyAct & "!$E$5:$P$5"
+        Dim tranCumul As String = "=INDEX(" & RepMonthlyAct & "!$A$+:$P$+,,$E$3)"
+        Dim tranCumF As String = "=SUM(INDEX(" & RepMonthlyAct & "!$A$+:$P$+,,5):" & "INDEX(" & RepMonthlyAct & "!$A$+:$P$+,,$E$3))"
+        Dim avlfund As String
+        Dim e As Worksheet = CType(MyBook.Sheets(RepMonthlyAct), Worksheet)
+        ' Read before e is pointed at RepMonthlyRst. This value becomes the default choice in
+        ' D5.
+        avlfund = CStr(e.Range("E5").Value)
+
+        '年度決算　月次結果
+        UnprotectSheet(RepMonthlyRst)
+        e = CType(MyBook.Sheets(RepMonthlyRst), Worksheet)
+        DeleteAllShapes(e, "All")
+        ProtectSheet(RepMonthlyRst)
+        CopyCellsAll(SetRepMonthlyRst, RepMonthlyRst)
+        Dim curFUND, curMONTH, rFundCode, rMonthCode, field As String
+        Dim iRow, iCol, nCount As Integer
+        With e
+            CType(.Cells, Range).Font.Name = FontName
+            ' Inside each found formula, the text of N2 followed by an ampersand and a quote
+            ' is replaced by a quote followed by the text of O2.
+            rFundCode = CType(.Range("N2"), Range).Value
+            rMonthCode = CType(.Range("O2"), Range).Value
+            curFUND = rFundCode & "&"""
+            curMONTH = """" & rMonthCode
+            nCount = CType(.Range("P2"), Range).Value
+            field = CType(.Range("Q2"), Range).Value
+            Dim curFound As String = ""
+            ' Searches Q3 down to row P2 + 2 for the first cell whose value equals Q2 and
+            ' takes its formula. With no match, curFound stays empty and E1 is emptied. The
+            ' column S search with R2 and S2 works the same way for F1.
+            For iRow = 1 To nCount
+                iCol = iRow + 2
+                If field = CStr(CType(.Range("Q" & CStr(iCol)), Range).Value) Then
+                    curFound = CType(.Range("Q" & CStr(iCol)), Range).Formula
+                    curFound = Replace(curFound, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
+                    curFound = Replace(curFound, curFUND, curMONTH, 1, -1, CompareMethod.Binary)
+                    Exit For
+                End If
+            Next iRow
+            nCount = CType(.Range("R2"), Range).Value
+            field = CType(.Range("S2"), Range).Value
+            Dim durFound As String = ""
+            For iRow = 1 To nCount
+                iCol = iRow + 2
+                If field = CStr(CType(.Range("S" & CStr(iCol)), Range).Value) Then
+                    durFound = CType(.Range("S" & CStr(iCol)), Range).Formula
+                    durFound = Replace(durFound, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
+                    durFound = Replace(durFound, curFUND, curMONTH, 1, -1, CompareMethod.Binary)
+                    Exit For
+                End If
+            Next iRow
+            CType(.Range("E1"), Range).Formula = curFound
+            CType(.Range("F1"), Range).Formula = durFound
+            CType(.Range("E3"), Range).Formula = Replace(CStr(CType(.Range("E3"), Range).Formula), SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
+            CType(.Range("E5"), Range).Formula = Replace(CStr(CType(.Range("E5"), Range).Formula), SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
+            With CType(.Range("D5"), Range)
+                With .Validation
+                    .Delete()
+                    .Add(XlDVType.xlValidateList, XlDVAlertStyle.xlValidAlertWarning, XlFormatConditionOperator.xlBetween, fundCF)
+                End With
+                .Value = avlfund
+            End With
+            .Columns("I:S").Clear()
+            DeleteAllShapes(e, "Special Figure 1")
+            Dim endRow As Integer
+            Dim strTemp As String
+            MakeSheetFromTemplate(RepMonthlyRst, 6, endRow)
+            CType(.Cells(RstOrg + 1, 3), Range).Value = totalCarriedForward
+            For iRow = RstOrg + 1 To RedAft
+                ' '=C6' is a fixed address. It refers to the carry-forward cell only while
+                ' RstOrg + 1 is 6.
+                If iRow = RstOrg + 1 Then
+                    CType(.Cells(iRow, 4), Range).Value = ""
+                    CType(.Cells(iRow, 5), Range).Formula = "=C6"
+                Else
+                    If CType(.Cells(iRow, 3), Range).HasFormula Then
+                        avlfund = CType(.Cells(iRow, 3), Range).Formula
+                        ' Same capital-C substitution as in ArrangeActMonthlyRst, writing into
+                        ' columns D and E.
+                        CType(.Cells(iRow, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+                        CType(.Cells(iRow, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+                    Else
+                        strTemp = CStr(iRow)
+                        CType(.Cells(iRow, 4), Range).Formula = Replace(tranCumul, "+", strTemp, 1, -1, CompareMethod.Binary)
+                        CType(.Cells(iRow, 5), Range).Formula = Replace(tranCumF, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    End If
+                End If
+            Next iRow
+            For iRow = EstAft + 1 To EedAft
+                If CType(.Cells(iRow, 3), Range).HasFormula Then
+                    avlfund = CType(.Cells(iRow, 3), Range).Formula
+                    CType(.Cells(iRow, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+                    CType(.Cells(iRow, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+                Else
+                    strTemp = CStr(iRow)
+                    CType(.Cells(iRow, 4), Range).Formula = Replace(tranCumul, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    CType(.Cells(iRow, 5), Range).Formula = Replace(tranCumF, "+", strTemp, 1, -1, CompareMethod.Binary)
+                End If
+            Next iRow
+            avlfund = CType(.Cells(DifAft, 3), Range).Formula
+            CType(.Cells(DifAft, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+            CType(.Cells(DifAft, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+            ' Below DifAft, formulas that reach another sheet are recalculated and stored as
+            ' values, so clearing the setting sheets later cannot change them.
+            If endRow > DifAft Then
+                Dim cRange As Range = .Range(.Cells(DifAft + 1, 1), .Cells(endRow, 6))
+                For Each myCell As Range In cRange
+                    If myCell.HasFormula Then
+                        avlfund = myCell.Formula
+                        If InStr(avlfund, "!") <> 0 Then
+                            With CType(.Cells(myCell.Row, myCell.Column), Range)
+                                .Formula = avlfund
+                                .Calculate()
+                                .Value = .Value
+                            End With
+                        End If
+                    End If
+                Next myCell
+            End If
+            ' Formulas in columns A to F are hidden down to DifAft. Column F of the result
+            ' rows stays unlocked for entry once the sheet is protected.
+            CType(.Range(.Cells(1, 1), .Cells(DifAft, 6)), Range).FormulaHidden = True
+            With CType(.Range(.Cells(RstOrg + 1, 6), .Cells(RedAft, 6)), Range)
+                .Locked = False : .FormulaHidden = False
+            End With
+            With CType(.Range(.Cells(EstAft + 1, 6), .Cells(DifAft, 6)), Range)
+                .Locked = False : .FormulaHidden = False
+            End With
+            ' The sheet is made visible only so it can be activated and A1 selected; it is
+            ' then very hidden again.
+            .Visible = XlSheetVisibility.xlSheetVisible
+            .Activate() : .Range("A1").Select()
+            ' With PrintCommunication off, the page setup changes are applied without
+            ' contacting the printer for each one. It is switched back on right after.
+            MyApp.PrintCommunication = False
+            With .PageSetup
+                .PrintArea = ""
+                .PrintArea = "A:F"
+            End With
+            MyApp.PrintCommunication = True
+            .Visible = XlSheetVisibility.xlSheetVeryHidden
+        End With
+        ProtectSheet(RepMonthlyRst)
+        e.Dispose()
+    End Sub
+    ''' <summary>
+    ''' Interim report: column D sums columns E to J of RepMonthlyAct, the first six monthly
+    ''' columns, and column E is D minus C through incDec. In both templates, '+' stands for the
+    ''' row number. Example: row 25 gives a sum over $E$25:$J$25 and '=D25-C25'.
+    ''' </summary>
+    Private Sub ArrangeRepInterimRst(ByVal totalCarriedForward As Long)
+        Dim avlfund As String
+        '前処理
+        '中間報告（前半６ヵ月）完成
+        Dim tranCumulF As String = "=SUM(" & RepMonthlyAct & "!$E$+:$J$+)"
+        Dim incDec As String = "=D+-C+"
+        UnprotectSheet(RepInterimRst)
+        Dim e As Worksheet = CType(MyBook.Sheets(RepInterimRst), Worksheet)
+        DeleteAllShapes(e, "All")
+        ProtectSheet(RepInterimRst)
+        CopyCellsAll(SetRepInterimRst, RepInterimRst)
+        Dim iRow, iCol, nCount As Integer
+        Dim field, strTemp As String
+        '中間報告（前半６ヵ月）
+        With e
+            Dim curFUND, rFundCode, rMonthCode As String
+            CType(.Cells, Range).Font.Name = FontName
+            rFundCode = CType(.Range("N2"), Range).Value
+            rMonthCode = CType(.Range("O2"), Range).Value
+            curFUND = rFundCode & "&"""
+            rMonthCode = """" & rMonthCode
+            nCount = CType(.Range("P2"), Range).Value
+            field = CType(.Range("Q2"), Range).Value
+            Dim curFound As String = ""
+            For iRow = 1 To nCount
+                iCol = iRow + 2
+                If field = CStr(CType(.Range("Q" & CStr(iCol)), Range).Value) Then
+                    curFound = CType(.Range("Q" & CStr(iCol)), Range).Formula
+                    curFound = Replace(curFound, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
+                    curFound = Replace(curFound, curFUND, rMonthCode, 1, -1, CompareMethod.Binary)
+                    Exit For
+                End If
+            Next iRow
+            ' F1 is taken from the sheet's own formula rather than from a lookup list, with
+            ' the same two substitutions applied.
+            avlfund = CType(.Range("F1"), Range).Formula
+            avlfund = Replace(avlfund, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
+            avlfund = Replace(avlfund, curFUND, rMonthCode, 1, -1, CompareMethod.Binary)
+            nCount = CType(.Range("R2"), Range).Value
+            field = CType(.Range("S2"), Range).Value
+            Dim durFound As String = ""
+            For iRow = 1 To nCount
+                iCol = iRow + 2
+                If field = CStr(CType(.Range("S" & CStr(iCol)), Range).Value) Then
+                    durFound = CType(.Range("S" & CStr(iCol)), Range).Formula
+                    durFound = Replace(durFound, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
+                    durFound = Replace(durFound, curFUND, rMonthCode, 1, -1, CompareMethod.Binary)
+                    Exit For
+                End If
+            Next iRow
+            .Range("A1:F5").FormulaHidden = False
+            ' E1, F1 and E2 are computed once and stored as values.
+            With CType(.Range("E1"), Range)
+                .Formula = curFound : .Calculate() : .Value = .Value
+            End With
+            With CType(.Range("F1"), Range)
+                .Formula = avlfund : .Calculate() : .Value = .Value
+            End With
+            With CType(.Range("E2"), Range)
+                .Formula = durFound : .Calculate() : .Value = .Value
+            End With
+            .Range("A1:F5").FormulaHidden = True
+            .Columns("I:S").Clear()
+            DeleteAllShapes(e, "Special Figure 1")
+            Dim endRow As Integer
+            MakeSheetFromTemplate(RepInterimRst, 6, endRow)
+            CType(.Cells(RstOrg + 1, 3), Range).Value = totalCarriedForward
+            For iRow = RstOrg + 1 To RedAft
+                strTemp = CStr(iRow)
+                If iRow = RstOrg + 1 Then
+                    strTemp = CStr(iRow)
+                    CType(.Cells(iRow, 4), Range).Formula = "=C6"
+                    CType(.Cells(iRow, 5), Range).Formula = Replace(incDec, "+", strTemp, 1, -1, CompareMethod.Binary)
+                Else
+                    If CType(.Cells(iRow, 3), Range).HasFormula Then
+                        avlfund = CType(.Cells(iRow, 3), Range).Formula
+                        CType(.Cells(iRow, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+                        CType(.Cells(iRow, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+                    Else
+                        strTemp = CStr(iRow)
+                        CType(.Cells(iRow, 4), Range).Formula = Replace(tranCumulF, "+", strTemp, 1, -1, CompareMethod.Binary)
+                        CType(.Cells(iRow, 5), Range).Formula = Replace(incDec, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    End If
+                End If
+            Next iRow
+            For iRow = EstAft + 1 To EedAft
+                If CType(.Cells(iRow, 3), Range).HasFormula Then
+                    avlfund = CType(.Cells(iRow, 3), Range).Formula
+                    CType(.Cells(iRow, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+                    CType(.Cells(iRow, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+                Else
+                    strTemp = CStr(iRow)
+                    CType(.Cells(iRow, 4), Range).Formula = Replace(tranCumulF, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    CType(.Cells(iRow, 5), Range).Formula = Replace(incDec, "+", strTemp, 1, -1, CompareMethod.Binary)
+                End If
+            Next iRow
+            avlfund = CType(.Cells(DifAft, 3), Range).Formula
+            CType(.Cells(DifAft, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+            CType(.Cells(DifAft, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+            If endRow > DifAft Then
+                Dim cRange As Range = .Range(.Cells(DifAft + 1, 1), .Cells(endRow, 6))
+                For Each myCell As Range In cRange
+                    If myCell.HasFormula Then
+                        avlfund = myCell.Formula
+                        If InStr(avlfund, "!") <> 0 Then
+                            With CType(.Cells(myCell.Row, myCell.Column), Range)
+                                .Formula = avlfund
+                                .Calculate()
+                                .Value = .Value
+                            End With
+                        End If
+                    End If
+                Next myCell
+            End If
+            CType(.Range(.Cells(1, 1), .Cells(DifAft, 6)), Range).FormulaHidden = True
+            With CType(.Range(.Cells(RstOrg + 1, 6), .Cells(RedAft, 6)), Range)
+                .Locked = False : .FormulaHidden = False
+            End With
+            With CType(.Range(.Cells(EstAft + 1, 6), .Cells(DifAft, 6)), Range)
+                .Locked = False : .FormulaHidden = False
+            End With
+            MyApp.PrintCommunication = False
+            With .PageSetup
+                .PrintArea = ""
+                .PrintArea = "A:F"
+            End With
+            MyApp.PrintCommunication = True
+        End With
+        ProtectSheet(RepInterimRst)
+        e.Dispose()
+    End Sub
+    ''' <summary>
+    ''' Annual report: column D points at column D of the same row on RepMonthlyAct, and column
+    ''' E is D minus C. Example: row 25 gives a reference to $D$25 on that sheet and '=D25-C25'.
+    ''' </summary>
+    Private Sub ArrangeRepAnnualRst(ByVal totalCarriedForward As Long)
+        Dim avlfund As String
+        '前処理
+        '年度報告書（年度決算）完成
+        Dim boxB As String = "=" & RepMonthlyAct & "!$D$+"
+        Dim bxinb As String = "=D+-C+"
+        '年度決算
+        UnprotectSheet(RepAnnualRst)
+        Dim e As Worksheet = CType(MyBook.Sheets(RepAnnualRst), Worksheet)
+        DeleteAllShapes(e, "All")
+        ProtectSheet(RepAnnualRst)
+        CopyCellsAll(SetRepAnnualRst, RepAnnualRst)
+        Dim iRow, iCol, nCount As Integer
+        Dim field, strTemp As String
+        With e
+            Dim curFUND, rFundCode, rMonthCode As String
+            CType(.Cells, Range).Font.Name = FontName
+            rFundCode = CType(.Range("N2"), Range).Value
+            rMonthCode = CType(.Range("O2"), Range).Value
+            curFUND = rFundCode & "&"""
+            rMonthCode = """" & rMonthCode
+            nCount = CType(.Range("P2"), Range).Value
+            field = CType(.Range("Q2"), Range).Value
+            Dim curFound As String = ""
+            For iRow = 1 To nCount
+                iCol = iRow + 2
+                If field = CStr(CType(.Range("Q" & CStr(iCol)), Range).Value) Then
+                    curFound = CType(.Range("Q" & CStr(iCol)), Range).Formula
+                    curFound = Replace(curFound, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
+                    curFound = Replace(curFound, curFUND, rMonthCode, 1, -1, CompareMethod.Binary)
+                    Exit For
+                End If
+            Next iRow
+            avlfund = CType(.Range("F1"), Range).Formula
+            avlfund = Replace(avlfund, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
+            avlfund = Replace(avlfund, curFUND, rMonthCode, 1, -1, CompareMethod.Binary)
+            nCount = CType(.Range("R2"), Range).Value
+            field = CType(.Range("S2"), Range).Value
+            Dim durFound As String = ""
+            For iRow = 1 To nCount
+                iCol = iRow + 2
+                If field = CStr(CType(.Range("S" & CStr(iCol)), Range).Value) Then
+                    durFound = CType(.Range("S" & CStr(iCol)), Range).Formula
+                    durFound = Replace(durFound, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
+                    durFound = Replace(durFound, curFUND, rMonthCode, 1, -1, CompareMethod.Binary)
+                    Exit For
+                End If
+            Next iRow
+            .Range("A1:F5").FormulaHidden = False
+            With CType(.Range("E1"), Range)
+                .Formula = curFound : .Calculate() : .Value = .Value
+            End With
+            With CType(.Range("F1"), Range)
+                .Formula = avlfund : .Calculate() : .Value = .Value
+            End With
+            With CType(.Range("E2"), Range)
+                .Formula = durFound : .Calculate() : .Value = .Value
+            End With
+            .Range("A1:F5").FormulaHidden = True
+            .Columns("I:S").Clear()
+            DeleteAllShapes(e, "Special Figure 1")
+            Dim endRow As Integer
+            MakeSheetFromTemplate(RepAnnualRst, 6, endRow)
+            CType(.Cells(RstOrg + 1, 3), Range).Value = totalCarriedForward
+            For iRow = RstOrg + 1 To RedAft
+                If iRow = RstOrg + 1 Then
+                    strTemp = CStr(iRow)
+                    CType(.Cells(iRow, 4), Range).Formula = "=C6"
+                    CType(.Cells(iRow, 5), Range).Formula = Replace(bxinb, "+", strTemp, 1, -1, CompareMethod.Binary)
+                Else
+                    If CType(.Cells(iRow, 3), Range).HasFormula Then
+                        avlfund = CType(.Cells(iRow, 3), Range).Formula
+                        CType(.Cells(iRow, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+                        CType(.Cells(iRow, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+                    Else
+                        strTemp = CStr(iRow)
+                        CType(.Cells(iRow, 4), Range).Formula = Replace(boxB, "+", strTemp, 1, -1, CompareMethod.Binary)
+                        CType(.Cells(iRow, 5), Range).Formula = Replace(bxinb, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    End If
+                End If
+            Next iRow
+            For iRow = EstAft + 1 To EedAft
+                If CType(.Cells(iRow, 3), Range).HasFormula Then
+                    avlfund = CType(.Cells(iRow, 3), Range).Formula
+                    CType(.Cells(iRow, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+                    CType(.Cells(iRow, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+                Else
+                    strTemp = CStr(iRow)
+                    CType(.Cells(iRow, 4), Range).Formula = Replace(boxB, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    CType(.Cells(iRow, 5), Range).Formula = Replace(bxinb, "+", strTemp, 1, -1, CompareMethod.Binary)
+                End If
+            Next iRow
+            avlfund = CType(.Cells(DifAft, 3), Range).Formula
+            CType(.Cells(DifAft, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+            CType(.Cells(DifAft, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+            If endRow > DifAft Then
+                Dim cRange As Range = .Range(.Cells(DifAft + 1, 1), .Cells(endRow, 6))
+                For Each myCell As Range In cRange
+                    If myCell.HasFormula Then
+                        avlfund = myCell.Formula
+                        If InStr(avlfund, "!") <> 0 Then
+                            With CType(.Cells(myCell.Row, myCell.Column), Range)
+                                .Formula = avlfund
+                                .Calculate()
+                                .Value = .Value
+                            End With
+                        End If
+                    End If
+                Next myCell
+            End If
+            CType(.Range(.Cells(1, 1), .Cells(DifAft, 6)), Range).FormulaHidden = True
+            With CType(.Range(.Cells(RstOrg + 1, 6), .Cells(RedAft, 6)), Range)
+                .Locked = False : .FormulaHidden = False
+            End With
+            With CType(.Range(.Cells(EstAft + 1, 6), .Cells(DifAft, 6)), Range)
+                .Locked = False : .FormulaHidden = False
+            End With
+            MyApp.PrintCommunication = False
+            With .PageSetup
+                .PrintArea = ""
+                .PrintArea = "A:F"
+            End With
+            MyApp.PrintCommunication = True
+        End With
+        ProtectSheet(RepAnnualRst)
+        e.Dispose()
+    End Sub
+    ''' <summary>
+    ''' Runs after all the report builders, which copy from these sheets. Their contents and
+    ''' shapes are removed and the sheets are very hidden.
+    ''' </summary>
+    Private Sub HideReportSettingSheets()
+        UnprotectSheet(SetRepMonthlyRst)
+        Dim wsMonthly As Worksheet = CType(MyBook.Sheets(SetRepMonthlyRst), Worksheet)
+        DeleteAllShapes(wsMonthly, "All")
+        CType(wsMonthly.Cells, Range).Clear()
+        ProtectSheet(SetRepMonthlyRst)
+        UnprotectSheet(SetRepInterimRst)
+        Dim wsInterim As Worksheet = CType(MyBook.Sheets(SetRepInterimRst), Worksheet)
+        DeleteAllShapes(wsInterim, "All")
+        CType(wsInterim.Cells, Range).Clear()
+        ProtectSheet(SetRepInterimRst)
+        UnprotectSheet(SetRepAnnualRst)
+        Dim wsAnnual As Worksheet = CType(MyBook.Sheets(SetRepAnnualRst), Worksheet)
+        DeleteAllShapes(wsAnnual, "All")
+        CType(wsAnnual.Cells, Range).Clear()
+        ProtectSheet(SetRepAnnualRst)
+        wsMonthly.Visible = XlSheetVisibility.xlSheetVeryHidden
+        wsInterim.Visible = XlSheetVisibility.xlSheetVeryHidden
+        wsAnnual.Visible = XlSheetVisibility.xlSheetVeryHidden
+        wsMonthly.Dispose()
+        wsInterim.Dispose()
+        wsAnnual.Dispose()
+    End Sub
+    ''' <summary>
+    ''' Replaces the master while keeping the ledger. Each entry's mapping cell in column 5 must
+    ''' name a row of the new list in the same block. Invalid cells turn pink, and nothing is
+    ''' changed until all of them are valid.
+    ''' </summary>
+    Private Sub RegReplMaster_Click()
+        If TempConvert = False Then
+            Exit Sub
+        End If
+        Dim cnvArray() As MasterConversionData
+        Dim startRow(2), nData(2) As Integer
+        Dim nn, nRow, inValidCount As Integer
+        Erase cnvArray
+        'マスタ変換表の設定値チェック
+        UnprotectSheet(WshtReplaceMaster)
+        inValidCount = 0
+        ' Block 1 starts at row 7. The row above each block holds its entry count in column 5
+        ' and the new list's count in column 7.
+        startRow(0) = 7
+        Dim e As Worksheet = CType(MyBook.Sheets(WshtReplaceMaster), Worksheet)
+        Dim idx, idr As Integer
+        With e
+            For idx = 0 To 2
+                nData(idx) = CType(.Cells(startRow(idx) - 1, 5), Range).Value
+                nRow = CType(.Cells(startRow(idx) - 1, 7), Range).Value
+                With .Range(.Cells(startRow(idx) + 1, 5), .Cells(startRow(idx) + nData(idx), 5))
+                    ' All mapping cells are reset to the plain fill first, so pink marks only
+                    ' this check's failures.
+                    .Interior.Color = RGB(255, 242, 204)
+                End With
+                For idr = 1 To nData(idx)
+                    ' A mapping must be numeric and lie between 1 and the new list's count. A
+                    ' non-integer number passes the check and is rounded by the Integer
+                    ' conversion.
+                    If IsNumeric(.Cells(startRow(idx) + idr, 5).Value) Then
+                        nn = CType(.Cells(startRow(idx) + idr, 5).Value, Integer)
+                        If nn < 1 Or nn > nRow Then
+                            inValidCount = 1
+                            .Cells(startRow(idx) + idr, 5).Interior.Color = RGB(255, 153, 204)
+                        End If
+                    Else
+                        inValidCount = 1
+                        .Cells(startRow(idx) + idr, 5).Interior.Color = RGB(255, 153, 204)
+                    End If
+                Next idr
+                ' The next block starts after the longer of the two lists plus 2 rows.
+                ' Example: a block starting at row 7 with 5 entries and 8 new rows puts the
+                ' next block at row 17.
+                If idx < 2 Then
+                    nn = nData(idx)
+                    If nRow > nn Then
+                        nn = nRow
+                    End If
+                    startRow(idx + 1) = startRow(idx) + nn + 2
+                End If
+            Next idx
+            ' inValidCount is a 0/1 flag, and any non-zero value counts as True.
+            If inValidCount Then
+                MessageOut("ピンクのセルに適切な[新No.]を示す数値が入力されていません。" & vbCrLf &
+                           "データを見直し再度[登録実施]ボタンをクリックするか" & vbCrLf &
+                           "キャンセルしてください。", MessageBoxButtons.OK, "Confirm", MessageBoxIcon.Exclamation)
+            Else
+                '配列宣言
+                ReDim cnvArray(nData(0) + nData(1) + nData(2) - 1)
+                'マスタ変換表
+                nn = -1
+                ' cnvArray holds one record per entry across all three blocks, in block order.
+                ' CurCode comes from column 4 of the entry row. The new code, account and item
+                ' come from columns 10, 8 and 9 of the new-list row that the entry names.
+                Dim iCash As Integer
+                For idx = 0 To 2
+                    iCash = nData(idx)
+                    For idr = 1 To iCash
+                        nRow = CType(.Cells(startRow(idx) + idr, 5).Value, Integer)
+                        nn = nn + 1
+                        cnvArray(nn).CurCode = CType(.Cells(startRow(idx) + idr, 4).Value, Integer)
+                        cnvArray(nn).NewCode = CType(.Cells(startRow(idx) + nRow, 10).Value, Integer)
+                        cnvArray(nn).NewAcct = CType(.Cells(startRow(idx) + nRow, 8).Value, String)
+                        cnvArray(nn).NewItem = CType(.Cells(startRow(idx) + nRow, 9).Value, String)
+                    Next idr
+                Next idx
+            End If
+        End With
+        ProtectSheet(WshtReplaceMaster)
+        ' From here the sequence follows RegInitMaster_Click, except that RegAccount remaps
+        ' the entries instead of resetting the ledger.
+        If inValidCount = 0 Then
+            'メニュー閉じ
+            InstMenuCnvM.Close() : CnvMButtonEventCollection = Nothing
+            '高速化
+            StartSpeedup()
+            '科目群コード再設定処理
+            RegAccount(cnvArray)
+            '年度報告書
+            MakeReportCover(2)
+            '暫定マスター削除
+            UnprotectSheet(WshtReplaceMaster)
+            ' e still refers to the replacement-master sheet from the check above, so this
+            ' clears that sheet. It runs after MakeReportCover(2), which reads it.
+            With e
+                With CType(.Cells, Range)
+                    .Clear()
+                End With
+                DeleteAllShapes(e, "All")
+                .Visible = XlSheetVisibility.xlSheetVeryHidden
+            End With
+            ProtectSheet(WshtReplaceMaster)
+            'マスター読込
+            e = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+            e.Activate()
+            'メニュー閉じ
+            InstMenuNewM.Close() : NewMButtonEventCollection = Nothing
+            '新マスターコピー（マスター登録）
+            TempConvert = False
+            ReplaceMaster()
+            '暫定マスター削除
+            TempMaster = False
+            '年度報告書設定関連
+            MakeAnnualReport()
+            '年度報告書設定関連非表示
+            HideReportSettingSheets()
+            'シート調整
+            e = CType(MyBook.Sheets(WshtAccount), Worksheet)
+            e.Activate()
+            'メニュー表示
+            ShowOrHideMenuForm()
+            EndSpeedup()
+            MessageOut("マスターおよび出納帳データを更新しました。", MessageBoxButtons.OK, "Info", MessageBoxIcon.Exclamation)
+        End If
+        e.Dispose()
+    End Sub
+    ''' <summary>
+    ''' One mapping: the old code, plus the new code, account and item that replace it.
+    ''' </summary>
+    Private Structure MasterConversionData
+        Friend CurCode, NewCode As Integer
+        Friend NewAcct, NewItem As String
+    End Structure
+    ''' <summary>
+    ''' Remaps the column 19 codes of the AcctCur entry rows starting at AcctSt. Codes match by
+    ''' absolute value and keep their sign. Example: a mapping from 12 to 30 turns -12 into -30.
+    ''' The first matching record wins.
+    ''' </summary>
+    Private Sub RegAccount(ByRef cnvArray() As MasterConversionData)
+        Dim lowerBound, upperBound, idx, idv, iCode As Integer
+        Dim replCode() As MasterConversionData
+        lowerBound = LBound(cnvArray) : upperBound = UBound(cnvArray)
+        ReDim replCode(AcctCur - 1)
+        Dim e As Worksheet = CType(MyBook.Sheets(WshtAccount), Worksheet)
+        With e
+            For idx = 0 To AcctCur - 1
+                iCode = CType(.Cells(AcctSt + idx, 19).Value, Integer)
+                For idv = lowerBound To upperBound
+                    If cnvArray(idv).CurCode = Math.Abs(iCode) Then
+                        replCode(idx).NewCode = cnvArray(idv).NewCode
+                        If iCode < 0 Then
+                            replCode(idx).NewCode = -replCode(idx).NewCode
+                        End If
+                        replCode(idx).NewAcct = cnvArray(idv).NewAcct
+                        replCode(idx).NewItem = cnvArray(idv).NewItem
+                        Exit For
+                    End If
+                Next idv
+            Next idx
+        End With
+        ' All codes are resolved before the sheet is unprotected and written.
+        UnprotectSheet(WshtAccount)
+        With e
+            For idx = 0 To AcctCur - 1
+                ' A row whose code has no mapping keeps the record's defaults, so code 0 and
+                ' an empty account and item are written.
+                CType(.Cells(AcctSt + idx, 4), Range).Value = replCode(idx).NewAcct
+                CType(.Cells(AcctSt + idx, 5), Range).Value = replCode(idx).NewItem
+                CType(.Cells(AcctSt + idx, 19), Range).Value = replCode(idx).NewCode
+            Next idx
+        End With
+        e.Dispose()
+        ProtectSheet(WshtAccount)
+    End Sub
+    ''' <summary>
+    ''' Discards the replacement-master sheet and clears the setting sheets, leaving the ledger
+    ''' and the master sheet unchanged.
+    ''' </summary>
+    Private Sub CancelReg_Click()
+        If TempConvert = False Then
+            Exit Sub
+        End If
+        'メニュー閉じ
+        InstMenuCnvM.Close() : CnvMButtonEventCollection = Nothing
+        '高速化
+        StartSpeedup()
+        '暫定マスター削除
+        UnprotectSheet(WshtReplaceMaster)
+        Dim e As Worksheet = CType(MyBook.Sheets(WshtReplaceMaster), Worksheet)
+        With e
+            With CType(.Cells, Range)
+                .Clear()
+            End With
+            DeleteAllShapes(e, "All")
+            .Visible = XlSheetVisibility.xlSheetVeryHidden
+        End With
+        ProtectSheet(WshtReplaceMaster)
+        'マスター読込
+        e = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+        e.Activate()
+        e.Dispose()
+        '新マスターコピー（マスター登録）
+        TempConvert = False
+        HideReportSettingSheets()
+        'メニュー表示
+        ShowOrHideMenuForm()
+        EndSpeedup()
+    End Sub
+End Class
