@@ -689,7 +689,7 @@ Partial Friend Class ButtonOfAccountHandlingEvent
         End If
 
         RowData.ValCntl(2) = Month(AcctDate)
-        RowData.ValCntl(3) = Day(AcctDate)
+        RowData.ValCntl(3) = DateAndTime.Day(AcctDate)
         RowData.ValDate = AcctDate
 
         If iGoTo > AcctNumSpecial - 1 + AcctNumRevenue Then
@@ -1144,7 +1144,7 @@ Partial Friend Class ButtonOfAccountHandlingEvent
                                 AcctCur = AcctCur + 1
 
                                 dataMod.ValCntl(2) = Month(dataMod.ValDate)
-                                dataMod.ValCntl(3) = Day(dataMod.ValDate)
+                                dataMod.ValCntl(3) = DateAndTime.Day(dataMod.ValDate)
                             End If
                         End If
 

@@ -751,7 +751,7 @@ ProcOut:
 
         wshtCurrentRep = CType(MyBook.Sheets(RepReportCover), Worksheet)
         ' D2 on the cover report sheet gives the first row of the current special-account
-        ' descriptions, which sit in column F.
+        ' descriptions, which sit in column G.
         iCovStRowSpecial = CInt(wshtCurrentRep.Range("D2").Value)
 
         wshtCnvMaster = CType(MyBook.Sheets(WshtReplaceMaster), Worksheet)
@@ -803,7 +803,7 @@ ProcOut:
                 ' list. For example, 3 current and 5 new accounts give descriptions to rows 1
                 ' to 3 only.
                 If iRow <= iBalanceSpecial Then
-                    .Cells(iCurRow, diColumn + 4).Value = CStr(wshtCurrentRep.Cells(iCovStRowSpecial + iRow - 1, 6).Value)
+                    .Cells(iCurRow, diColumn + 4).Value = CStr(wshtCurrentRep.Cells(iCovStRowSpecial + iRow - 1, 7).Value)
                 End If
 
                 .Range(.Cells(iCurRow, diColumn), .Cells(iCurRow, diColumn + 4)).Borders.LineStyle = True

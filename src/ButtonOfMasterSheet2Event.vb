@@ -97,7 +97,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             TransferSlipSt = CInt(.Range("I3").Value)
             TransferSlipCur = CInt(.Range("J3").Value)
             .Range("A6").Value = FYearStDate
-            .Cells(AcctSt, 2).Value = Month(FYearStDate) : .Cells(AcctSt, 3).Value = Day(FYearStDate)
+            .Cells(AcctSt, 2).Value = Month(FYearStDate) : .Cells(AcctSt, 3).Value = DateAndTime.Day(FYearStDate)
             .Cells(AcctSt, 8).Value = NewFiscalYearProperty.CFCash : .Cells(AcctSt, 9).Value = NewFiscalYearProperty.CFBank
             ' The surviving opening row takes the code of AccountSpecial(0) and an empty
             ' column 20.
@@ -510,8 +510,8 @@ Partial Friend Class ButtonOfMasterSheet2Event
     ''' Reads three consecutive lists from the replacement-master sheet. Each list has its count
     ''' in column iCol of row curRow1, a header row that is skipped, then one row per entry from
     ''' curRow1 + 2. Fields 0, 1 and 2 come from columns iColDesc, iColDesc + 1 and iColDesc +
-    ''' 3. The next count row is curRow1 + count + 2. Example: a count of 4 on row 6 gives
-    ''' entries on rows 8 to 11 and the next count on row 12.
+    ''' 3. The next count row is curRow1 + the larger of this count and the column 5 count + 2,
+    ''' as the sheet is laid out. Example: counts of 4 on row 6 give the next count on row 12.
     ''' </summary>
     Private Sub GetDescription(ByRef iOpCode As Integer, ByRef nameArray1(,) As String, ByRef nArray1 As Integer,
                                ByRef nameArray2(,) As String, ByRef nArray2 As Integer, ByRef nameArray3(,) As String,
@@ -536,7 +536,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
                 nameArray1(2, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc + 3), Range).Value
             Next nicv
             'nameArray2
-            curRow1 = curRow1 + nArray1 + 2
+            curRow1 = curRow1 + Math.Max(nArray1, CInt(.Cells(curRow1, 5).Value)) + 2
             nArray2 = CType(.Cells(curRow1, iCol), Range).Value
             ReDim nameArray2(2, nArray2 - 1)
             For nicv = 1 To nArray2
@@ -545,7 +545,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
                 nameArray2(2, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc + 3), Range).Value
             Next nicv
             'nameArray3
-            curRow1 = curRow1 + nArray2 + 2
+            curRow1 = curRow1 + Math.Max(nArray2, CInt(.Cells(curRow1, 5).Value)) + 2
             nArray3 = CType(.Cells(curRow1, iCol), Range).Value
             ReDim nameArray3(2, nArray3 - 1)
             For nicv = 1 To nArray3
