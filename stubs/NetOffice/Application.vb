@@ -221,6 +221,7 @@ Namespace NetOffice.ExcelApi
             Dim found As Boolean = False, m As Double = 0
             For Each a As Object In New Object() {Arg1}.Concat(Args)
                 For Each v As Object In Range.Values(a)
+                    If TypeOf v Is Integer Then Continue For    ' an error value
                     v = Range.Plain(v)
                     If TypeOf v Is Double Then
                         If Not found OrElse CDbl(v) > m Then m = CDbl(v)

@@ -15,7 +15,6 @@ Namespace NetOffice.ExcelApi.Enums
     Public Enum XlYesNoGuess : xlGuess = 0 : xlYes = 1 : xlNo = 2 : End Enum
     Public Enum XlSortOrientation : xlSortColumns = 1 : xlSortRows = 2 : End Enum
     Public Enum XlSortMethod : xlPinYin = 1 : xlStroke = 2 : End Enum
-    Public Enum XlSortOrder : xlAscending = 1 : xlDescending = 2 : End Enum
     Public Enum XlDVType : xlValidateInputOnly = 0 : xlValidateWholeNumber = 1 : xlValidateDecimal = 2 : xlValidateList = 3 : End Enum
     Public Enum XlDVAlertStyle : xlValidAlertStop = 1 : xlValidAlertWarning = 2 : xlValidAlertInformation = 3 : End Enum
     Public Enum XlWBATemplate : xlWBATWorksheet = -4167 : xlWBATChart = -4109 : End Enum

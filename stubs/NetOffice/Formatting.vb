@@ -11,8 +11,9 @@ Namespace NetOffice.ExcelApi
             Return XLColor.FromArgb(255, v And &HFF, (v >> 8) And &HFF, (v >> 16) And &HFF)
         End Function
 
-        Friend Function FromXl(c As XLColor) As Integer
+        Friend Function FromXl(c As XLColor, Optional theme As IXLTheme = Nothing) As Integer
             Try
+                If c.ColorType = XLColorType.Theme AndAlso theme IsNot Nothing Then c = theme.ResolveThemeColor(c.ThemeColor)
                 Dim d As System.Drawing.Color = c.Color
                 Return d.R + d.G * 256 + d.B * 65536
             Catch
@@ -90,7 +91,7 @@ Namespace NetOffice.ExcelApi
             Get
                 Dim f As IXLFill = Rng.Ws.Cell(Rng.R1, Rng.C1).Style.Fill
                 If f.PatternType = XLFillPatternValues.None Then Return &HFFFFFF
-                Return FromXl(f.BackgroundColor)
+                Return FromXl(f.BackgroundColor, Rng.Ws.Workbook.Theme)
             End Get
             Set(value As Object)
                 Dim s As IXLStyle = Rng.Style()
@@ -233,8 +234,7 @@ Namespace NetOffice.ExcelApi
         ''' <summary>A "cell value equals Formula1" rule (relative to the range's top-left cell).</summary>
         Public Function Add(Type As XlFormatConditionType, Optional [Operator] As Object = Nothing,
                             Optional Formula1 As Object = Nothing, Optional Formula2 As Object = Nothing) As FormatCondition
-            Dim f As String = CStr(Formula1)
-            If f.StartsWith("=") Then f = f.Substring(1)
+            Dim f As String = CStr(Formula1)     ' "=..." is a formula for ClosedXML too
             Dim cf As IXLConditionalFormat = Rng.XlRange().AddConditionalFormat()
             If Type = XlFormatConditionType.xlExpression Then
                 cf.WhenIsTrue(f)
@@ -307,8 +307,7 @@ Namespace NetOffice.ExcelApi
         Public Sub Add(Type As XlDVType, Optional AlertStyle As Object = Nothing, Optional [Operator] As Object = Nothing,
                        Optional Formula1 As Object = Nothing, Optional Formula2 As Object = Nothing)
             Dim dv As IXLDataValidation = Rng.XlRange().CreateDataValidation()
-            Dim f As String = CStr(Formula1)
-            dv.List(If(f.StartsWith("="), f.Substring(1), """" & f & """"), True)
+            dv.List(CStr(Formula1).TrimStart("="c), True)
             If AlertStyle IsNot Nothing AndAlso CInt(AlertStyle) = XlDVAlertStyle.xlValidAlertWarning Then dv.ErrorStyle = XLErrorStyle.Warning
             If AlertStyle IsNot Nothing AndAlso CInt(AlertStyle) = XlDVAlertStyle.xlValidAlertInformation Then dv.ErrorStyle = XLErrorStyle.Information
         End Sub

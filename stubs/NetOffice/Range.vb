@@ -117,12 +117,6 @@ Namespace NetOffice.ExcelApi
             End Get
         End Property
 
-        Public ReadOnly Property EntireRow As Range
-            Get
-                Return New Range(Sheet, R1, 1, R2, MaxCol, KindRows)
-            End Get
-        End Property
-
         ''' <summary>Rows for Rows, columns for Columns, else cells.</summary>
         Public ReadOnly Property Count As Integer
             Get
@@ -143,29 +137,6 @@ Namespace NetOffice.ExcelApi
                 Return C1
             End Get
         End Property
-
-        Public ReadOnly Property Worksheet As Worksheet
-            Get
-                Return Sheet
-            End Get
-        End Property
-
-        Public ReadOnly Property Address(Optional RowAbsolute As Object = Nothing, Optional ColumnAbsolute As Object = Nothing) As String
-            Get
-                Dim a As String = "$" & ColumnLetters(C1) & "$" & R1
-                If R1 = R2 AndAlso C1 = C2 Then Return a
-                Return a & ":$" & ColumnLetters(C2) & "$" & R2
-            End Get
-        End Property
-
-        Friend Shared Function ColumnLetters(c As Integer) As String
-            Dim s As String = ""
-            Do While c > 0
-                s = ChrW(AscW("A"c) + (c - 1) Mod 26) & s
-                c = (c - 1) \ 26
-            Loop
-            Return s
-        End Function
 
         ''' <summary>The part of the range that can hold content (whole rows/columns cut at the last used cell).</summary>
         Friend Function Clamp() As Integer()
@@ -196,14 +167,14 @@ Namespace NetOffice.ExcelApi
             Return Ws.Cell(R1, C1).Style
         End Function
 
+        ''' <summary>A snapshot of the cells (row-major), or of the rows/columns; whole rows/columns stop at the used part.</summary>
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Dim list As New List(Of Range)
+            Dim list As New List(Of Range), b As Integer() = Clamp()
             If Kind = KindRows Then
-                For r As Integer = R1 To R2 : list.Add(New Range(Sheet, r, C1, r, C2, KindRows)) : Next
+                For r As Integer = b(0) To b(2) : list.Add(New Range(Sheet, r, C1, r, C2, KindRows)) : Next
             ElseIf Kind = KindColumns Then
-                For c As Integer = C1 To C2 : list.Add(New Range(Sheet, R1, c, R2, c, KindColumns)) : Next
+                For c As Integer = b(1) To b(3) : list.Add(New Range(Sheet, R1, c, R2, c, KindColumns)) : Next
             Else
-                Dim b As Integer() = Clamp()
                 For r As Integer = b(0) To b(2)
                     For c As Integer = b(1) To b(3) : list.Add(New Range(Sheet, r, c, r, c)) : Next
                 Next
@@ -297,15 +268,6 @@ Namespace NetOffice.ExcelApi
             End Set
         End Property
 
-        Public Property Value2 As Object
-            Get
-                Return Value
-            End Get
-            Set(v As Object)
-                Value = v
-            End Set
-        End Property
-
         ' Writes an array cell by cell, or one value into every cell (clearing only the used part).
         Private Sub WriteEach(value As Object, setter As Action(Of IXLCell, Object))
             If TypeOf value Is Array AndAlso CType(value, Array).Rank = 2 Then
@@ -357,7 +319,7 @@ Namespace NetOffice.ExcelApi
                         cell.Value = d
                     ElseIf String.Equals(s, "TRUE", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(s, "FALSE", StringComparison.OrdinalIgnoreCase) Then
                         cell.Value = String.Equals(s, "TRUE", StringComparison.OrdinalIgnoreCase)
-                    ElseIf s.IndexOfAny("0123456789".ToCharArray()) >= 0 AndAlso DateTime.TryParse(s, Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.None, dt) Then
+                    ElseIf (s Like "*#/#*" OrElse s Like "*#-#*") AndAlso DateTime.TryParse(s, Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.None, dt) Then
                         SetDate(cell, dt)
                     Else
                         cell.Value = s
@@ -469,8 +431,6 @@ Namespace NetOffice.ExcelApi
             ElseIf WholeColumns Then
                 MarkDeletedReferences(False, C1, C2)
                 Ws.Columns(C1, C2).Delete()
-            ElseIf Shift IsNot Nothing AndAlso CInt(Shift) = -4159 Then
-                XlRange().Delete(XLShiftDeletedCells.ShiftCellsLeft)
             Else
                 XlRange().Delete(XLShiftDeletedCells.ShiftCellsUp)
             End If
@@ -479,11 +439,6 @@ Namespace NetOffice.ExcelApi
         ''' <summary>Sets the sheet's selection; ActiveCell becomes the top-left cell.</summary>
         Public Sub [Select]()
             Sheet.SelRow = R1 : Sheet.SelCol = C1 : Sheet.SelRow2 = R2 : Sheet.SelCol2 = C2
-        End Sub
-
-        Public Sub Activate()
-            Sheet.Activate()
-            [Select]()
         End Sub
 
         ''' <summary>With a destination: copies values, formulas (relative references shifted) and formats,

@@ -60,12 +60,6 @@ Namespace NetOffice.ExcelApi
             End Get
         End Property
 
-        Public ReadOnly Property Worksheets As Sheets
-            Get
-                Return New Sheets(Me)
-            End Get
-        End Property
-
         ''' <summary>File name with extension ("Book1" while unsaved).</summary>
         Public ReadOnly Property Name As String
             Get
@@ -132,12 +126,17 @@ Namespace NetOffice.ExcelApi
 
         ''' <summary>Stored in the file (without password), not enforced.</summary>
         Public Sub Protect(Optional Password As Object = Nothing, Optional [Structure] As Object = Nothing, Optional Windows As Object = Nothing)
-            If Xl.IsProtected Then Xl.Unprotect()
+            Unprotect(Password)
             Xl.Protect()
         End Sub
 
         Public Sub Unprotect(Optional Password As Object = Nothing)
-            If Xl.IsProtected Then Xl.Unprotect()
+            If Not Xl.IsProtected Then Return
+            Try
+                Xl.Unprotect()
+            Catch When Password IsNot Nothing
+                Xl.Unprotect(CStr(Password))
+            End Try
         End Sub
 
         Public Sub Dispose()

@@ -55,10 +55,6 @@ Namespace NetOffice.ExcelApi
             Book.App.ActiveBook = CType(Book, Workbook)
         End Sub
 
-        Public Sub [Select](Optional Replace As Object = Nothing)
-            Activate()
-        End Sub
-
         ''' <summary>No-op: formula values are computed when read.</summary>
         Public Sub Calculate()
         End Sub
@@ -128,7 +124,7 @@ Namespace NetOffice.ExcelApi
                            Optional AllowDeletingColumns As Object = Nothing, Optional AllowDeletingRows As Object = Nothing,
                            Optional AllowSorting As Object = Nothing, Optional AllowFiltering As Object = Nothing,
                            Optional AllowUsingPivotTables As Object = Nothing)
-            If Ws.Protection.IsProtected Then Ws.Unprotect()
+            Unprotect(Password)
             Dim p As IXLSheetProtection = Ws.Protect()
             If IsTrue(AllowFormattingCells) Then p.AllowElement(XLSheetProtectionElements.FormatCells)
             If IsTrue(AllowFormattingColumns) Then p.AllowElement(XLSheetProtectionElements.FormatColumns)
@@ -139,8 +135,14 @@ Namespace NetOffice.ExcelApi
             Return v IsNot Nothing AndAlso CBool(v)
         End Function
 
+        ''' <summary>Clears protection (one set by a password elsewhere needs that password).</summary>
         Public Sub Unprotect(Optional Password As Object = Nothing)
-            If Ws.Protection.IsProtected Then Ws.Unprotect()
+            If Not Ws.Protection.IsProtected Then Return
+            Try
+                Ws.Unprotect()
+            Catch When Password IsNot Nothing
+                Ws.Unprotect(CStr(Password))
+            End Try
         End Sub
 
         ''' <summary>Copies the sheet before Before or after After (in that sheet's book); "Name (2)" on a clash.</summary>
@@ -163,6 +165,7 @@ Namespace NetOffice.ExcelApi
             Loop
             Dim copy As IXLWorksheet = Ws.CopyTo(toBook.Xl, newName, pos)
             copy.Visibility = Ws.Visibility
+            copy.Protection.CopyFrom(Ws.Protection)
             Dim w As Worksheet = toBook.Wrap(copy)
             For Each s As Shape In ShapeList
                 w.ShapeList.Add(New Shape(w, s.Name))
@@ -328,7 +331,6 @@ Namespace NetOffice.ExcelApi
         Public ReadOnly Property TextFrame2 As New TextFrame2
         Public ReadOnly Property Fill As New FillFormat
         Public ReadOnly Property ControlFormat As New ControlFormat
-        Public Property Type As Integer = 17    ' msoTextBox
 
         Friend Sub New(sheet As Worksheet, name As String)
             Me.Sheet = sheet : Me.Name = name
