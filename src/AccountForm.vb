@@ -18,17 +18,15 @@ Friend Class AccountForm
     End Sub
 
     Private Sub Accept_Click(sender As Object, e As EventArgs) Handles Accept.Click
-        ' The button's DialogResult is applied before this handler runs. Resetting it to None
-        ' keeps the dialog open until the input converts: GetFormData uses CDate and CLng, and
-        ' with no cash button chosen the amount would silently go to the bank column.
-        Me.DialogResult = DialogResult.None
-        If Not CheckEntry(TextBox1, TextBox2, NumButton4, NumTextBox) Then Exit Sub
-        If Not (CashButton1.Checked Or CashButton2.Checked Or CashButton3.Checked) Then
-            MessageOut("現金・口座を選択してください。", MessageBoxButtons.OK, "Confirm", MessageBoxIcon.Exclamation)
-            Exit Sub
+        ' As in RevenueCodeForm, the dialog stays open until the input is complete: GetFormData
+        ' uses CDate and CLng, and with no cash button chosen the amount would silently go to the
+        ' bank column. The button has no DialogResult of its own (under Mono a designer OK closes
+        ' the dialog even when the handler resets it to None); OK is set here.
+        If CheckEntry(TextBox1, TextBox2, NumButton4, NumTextBox) And
+           (CashButton1.Checked Or CashButton2.Checked Or CashButton3.Checked) Then
+            Me.DialogResult = DialogResult.OK
+            HideFormWithoutFlicker(Me)
         End If
-        Me.DialogResult = DialogResult.OK
-        HideFormWithoutFlicker(Me)
     End Sub
 
     Private Sub NumButton_CheckedChanged(sender As Object, e As EventArgs) _
@@ -38,22 +36,21 @@ Friend Class AccountForm
 
     ''' <summary>
     ''' True when the date, the amount (a whole number) and a typed slip number convert.
-    ''' Otherwise tells the user which one is wrong. Shared with BankForm.
+    ''' Otherwise the first wrong box gets the focus with its text selected. Shared with BankForm.
     ''' </summary>
     Friend Shared Function CheckEntry(ByVal dateBox As TextBox, ByVal amountBox As TextBox,
                                       ByVal manualButton As RadioButton, ByVal numBox As TextBox) As Boolean
-        Dim msg As String = ""
+        Dim wrongBox As TextBox = Nothing
         If Not IsDate(dateBox.Text) Then
-            msg = "日付を正しく入力してください。（例：2024/04/01）"
-        ElseIf Not IsNumeric(amountBox.Text) Then
-            msg = "金額を数字で入力してください。"
-        ElseIf CDbl(amountBox.Text) <> Fix(CDbl(amountBox.Text)) Then
-            msg = "金額を整数で入力してください。"
+            wrongBox = dateBox
+        ElseIf Not IsNumeric(amountBox.Text) OrElse CDbl(amountBox.Text) <> Fix(CDbl(amountBox.Text)) Then
+            wrongBox = amountBox
         ElseIf manualButton.Checked And Not IsNumeric(numBox.Text) Then
-            msg = "伝票番号を数字で入力してください。"
+            wrongBox = numBox
         End If
-        If msg = "" Then Return True
-        MessageOut(msg, MessageBoxButtons.OK, "Confirm", MessageBoxIcon.Exclamation)
+        If wrongBox Is Nothing Then Return True
+        wrongBox.Focus()
+        wrongBox.SelectAll()
         Return False
     End Function
 

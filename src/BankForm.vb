@@ -19,16 +19,13 @@ Friend Class BankForm
     End Sub
 
     Private Sub Accept_Click(sender As Object, e As EventArgs) Handles Accept.Click
-        ' As in AccountForm, the dialog stays open until the input converts. Without a chosen
+        ' As in AccountForm, the dialog stays open until the input is complete. Without a chosen
         ' account SetParm would find no transfer code.
-        Me.DialogResult = DialogResult.None
-        If Not AccountForm.CheckEntry(TextBox1, TextBox2, NumButton4, NumTextBox) Then Exit Sub
-        If Not (AcctButton1.Checked Or AcctButton2.Checked) Then
-            MessageOut("入出金の種類を選択してください。", MessageBoxButtons.OK, "Confirm", MessageBoxIcon.Exclamation)
-            Exit Sub
+        If AccountForm.CheckEntry(TextBox1, TextBox2, NumButton4, NumTextBox) And
+           (AcctButton1.Checked Or AcctButton2.Checked) Then
+            Me.DialogResult = DialogResult.OK
+            HideFormWithoutFlicker(Me)
         End If
-        Me.DialogResult = DialogResult.OK
-        HideFormWithoutFlicker(Me)
     End Sub
 
     ' GetFormData stores the box's number for codes 1 and 2 without testing NumButton1, so

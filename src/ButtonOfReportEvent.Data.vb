@@ -136,8 +136,9 @@ Partial Friend Class ButtonOfReportEvent
             Next ir
             .Range("F1").Formula = "=SUBTOTAL(9,F3:F" & rowSheet & ")"
             If rowSheet > 3 Then
-                wkRange1 = .Range(.Cells(3, 1), .Cells(3, 8))
-                wkRange2 = .Range(.Cells(4, 1), .Cells(rowSheet, 8))
+                ' Row 3's formats (columns A to G) are pasted onto every later data row.
+                wkRange1 = .Range(.Cells(3, 1), .Cells(3, 7))
+                wkRange2 = .Range(.Cells(4, 1), .Cells(rowSheet, 7))
                 wkRange1.Copy()
                 wkRange2.PasteSpecial(XlPasteType.xlPasteFormats)
                 CType(MyApp, Excel._Application).CutCopyMode = CType(0, XlCutCopyMode)

@@ -170,10 +170,10 @@ Partial Class InitForm
         Me.Accept.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Accept.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.Accept.Font = New System.Drawing.Font("Yu Gothic UI", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
-        Me.Accept.Location = New System.Drawing.Point(214, 262)
+        Me.Accept.Location = New System.Drawing.Point(200, 262)
         Me.Accept.Margin = New System.Windows.Forms.Padding(0)
         Me.Accept.Name = "Accept"
-        Me.Accept.Size = New System.Drawing.Size(86, 31)
+        Me.Accept.Size = New System.Drawing.Size(100, 34)
         Me.Accept.TabIndex = 12
         Me.Accept.Text = "OK"
         Me.Accept.UseVisualStyleBackColor = False
@@ -184,10 +184,10 @@ Partial Class InitForm
         Me.Cancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
         Me.Cancel.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.Cancel.Font = New System.Drawing.Font("Yu Gothic UI", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
-        Me.Cancel.Location = New System.Drawing.Point(324, 262)
+        Me.Cancel.Location = New System.Drawing.Point(310, 262)
         Me.Cancel.Margin = New System.Windows.Forms.Padding(0)
         Me.Cancel.Name = "Cancel"
-        Me.Cancel.Size = New System.Drawing.Size(86, 31)
+        Me.Cancel.Size = New System.Drawing.Size(100, 34)
         Me.Cancel.TabIndex = 13
         Me.Cancel.Text = "キャンセル"
         Me.Cancel.UseVisualStyleBackColor = False

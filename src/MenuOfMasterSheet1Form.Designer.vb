@@ -105,7 +105,6 @@ Partial Class MenuOfMasterSheet1Form
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.Color.Ivory
         Me.ClientSize = New System.Drawing.Size(170, 214)
-        Me.ControlBox = False
         Me.Controls.Add(Me.Button5)
         Me.Controls.Add(Me.Button4)
         Me.Controls.Add(Me.Button3)
@@ -118,7 +117,6 @@ Partial Class MenuOfMasterSheet1Form
         Me.MinimizeBox = False
         Me.Name = "MenuOfMasterSheet1Form"
         Me.ShowIcon = False
-        Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
         Me.Text = "新マスター"
         Me.TopMost = True

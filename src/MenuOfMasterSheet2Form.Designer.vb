@@ -60,7 +60,6 @@ Partial Class MenuOfMasterSheet2Form
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.Color.Ivory
         Me.ClientSize = New System.Drawing.Size(170, 94)
-        Me.ControlBox = False
         Me.Controls.Add(Me.Button2)
         Me.Controls.Add(Me.Button1)
         Me.Font = New System.Drawing.Font("Yu Gothic UI", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
@@ -70,7 +69,6 @@ Partial Class MenuOfMasterSheet2Form
         Me.MinimizeBox = False
         Me.Name = "MenuOfMasterSheet2Form"
         Me.ShowIcon = False
-        Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
         Me.Text = "マスター更新"
         Me.TopMost = True

@@ -73,7 +73,7 @@ Friend Module TestHelper
 
     Private Sub AnswerDialog(sender As Object, e As EventArgs)
         Dim top As Form = Nothing
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+        For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
             If f.Visible AndAlso f.Modal Then top = f
         Next
         If top Is Nothing OrElse top Is answeredForm Then
@@ -153,6 +153,7 @@ Friend Module TestHelper
     ''' Clicks a button of the main menu and waits until its work and its dialogs are done.
     Friend Sub Click(buttonName As String)
         OnUi(Sub() CType(Find(InstMenuMain, buttonName), Button).PerformClick())
+        answeredForm = Nothing
     End Sub
 
     ''' The value of a ledger cell, read through the stand-in.
