@@ -257,7 +257,7 @@ Partial Class AccountForm
         Me.Accept.Location = New System.Drawing.Point(200, 356)
         Me.Accept.Margin = New System.Windows.Forms.Padding(0)
         Me.Accept.Name = "Accept"
-        Me.Accept.Size = New System.Drawing.Size(110, 31)
+        Me.Accept.Size = New System.Drawing.Size(110, 34)
         Me.Accept.TabIndex = 18
         Me.Accept.TabStop = False
         Me.Accept.Text = "OK"
@@ -272,7 +272,7 @@ Partial Class AccountForm
         Me.Cancel.Location = New System.Drawing.Point(320, 356)
         Me.Cancel.Margin = New System.Windows.Forms.Padding(0)
         Me.Cancel.Name = "Cancel"
-        Me.Cancel.Size = New System.Drawing.Size(110, 31)
+        Me.Cancel.Size = New System.Drawing.Size(110, 34)
         Me.Cancel.TabIndex = 19
         Me.Cancel.TabStop = False
         Me.Cancel.Text = "キャンセル"

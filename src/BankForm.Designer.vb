@@ -243,7 +243,7 @@ Partial Class BankForm
         Me.Accept.Location = New System.Drawing.Point(200, 356)
         Me.Accept.Margin = New System.Windows.Forms.Padding(0)
         Me.Accept.Name = "Accept"
-        Me.Accept.Size = New System.Drawing.Size(110, 31)
+        Me.Accept.Size = New System.Drawing.Size(110, 34)
         Me.Accept.TabIndex = 17
         Me.Accept.TabStop = False
         Me.Accept.Text = "OK"
@@ -258,7 +258,7 @@ Partial Class BankForm
         Me.Cancel.Location = New System.Drawing.Point(320, 356)
         Me.Cancel.Margin = New System.Windows.Forms.Padding(0)
         Me.Cancel.Name = "Cancel"
-        Me.Cancel.Size = New System.Drawing.Size(110, 31)
+        Me.Cancel.Size = New System.Drawing.Size(110, 34)
         Me.Cancel.TabIndex = 18
         Me.Cancel.TabStop = False
         Me.Cancel.Text = "キャンセル"

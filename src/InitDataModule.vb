@@ -1,5 +1,3 @@
-Imports NetOffice.ExcelApi
-
 ''' <summary>
 ''' Loads the ledger header and the master into the globals and builds the entry dialogs from
 ''' the master. Runs at start-up and again after the master was replaced.
@@ -8,7 +6,7 @@ Friend Module InitDataModule
 
     Friend Sub InitData()
         Dim rc As Integer
-        Dim ws As Worksheet = MyBook.Sheets(WshtAccount)
+        Dim ws As NetOffice.ExcelApi.Worksheet = MyBook.Sheets(WshtAccount)
         ' Row 3 of the ledger: A3 start of the fiscal year, C3/D3 first entry row and number of
         ' entries, E3..J3 first number and count of the deposit, payment and transfer slips.
         With ws
@@ -98,7 +96,7 @@ Friend Module InitDataModule
     Friend Sub SetAccount(ByVal sheetName As String, ByRef special() As AccountData, ByRef nSpecial As Integer,
                           ByRef revenue() As AccountData, ByRef nRevenue As Integer,
                           ByRef expenditure() As AccountData, ByRef nExpenditure As Integer, ByRef ircode As Integer)
-        Dim ws As Worksheet = MyBook.Sheets(sheetName)
+        Dim ws As NetOffice.ExcelApi.Worksheet = MyBook.Sheets(sheetName)
         ircode = 0
         If ReadSection(ws, CInt(ws.Range("B5").Value), False, special, nSpecial) AndAlso
            ReadSection(ws, CInt(ws.Range("B6").Value), True, revenue, nRevenue) AndAlso
@@ -108,7 +106,7 @@ Friend Module InitDataModule
         ws.Dispose()
     End Sub
 
-    Private Function ReadSection(ByVal ws As Worksheet, ByVal r0 As Integer, ByVal withItems As Boolean,
+    Private Function ReadSection(ByVal ws As NetOffice.ExcelApi.Worksheet, ByVal r0 As Integer, ByVal withItems As Boolean,
                                  ByRef accts() As AccountData, ByRef n As Integer) As Boolean
         Dim c As Integer
         n = CInt(ws.Cells(r0 + 1, 1).Value)

@@ -154,11 +154,11 @@ Namespace Global.CommonModule
         ''' scaling it too would shrink it twice.
         ''' </summary>
         Friend Shared Sub ResetFontSize(ByVal ctrl As Control, ByVal ratio As Single)
-            Dim f As Font
+            Dim f As System.Drawing.Font
             For Each child As Control In ctrl.Controls
                 f = child.Font
                 If f IsNot ctrl.Font Then
-                    child.Font = New Font(f.FontFamily, f.Size * ratio, f.Style, f.Unit, f.GdiCharSet)
+                    child.Font = New System.Drawing.Font(f.FontFamily, f.Size * ratio, f.Style, f.Unit, f.GdiCharSet)
                 End If
                 ResetFontSize(child, ratio)
             Next

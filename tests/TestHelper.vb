@@ -83,7 +83,8 @@ Friend Module TestHelper
         End If
         If answers.Count > 0 Then
             answeredForm = top
-            answers.Dequeue()(top)
+            Dim handler As Action(Of Form) = answers.Dequeue()
+            top.BeginInvoke(New MethodInvoker(Sub() handler(top)))
         Else
             waitedTicks += 1
             If waitedTicks > 30 Then
@@ -131,7 +132,7 @@ Friend Module TestHelper
         Return Sub(f)
                    Dim b As Button = Nothing
                    For Each c As Button In AllButtons(f)
-                       If c.DialogResult = result Then b = c : Exit For
+                       If c.DialogResult = result OrElse c.Name = If(result = DialogResult.OK, "Accept", "Cancel") Then b = c : Exit For
                    Next
                    If b IsNot Nothing Then
                        b.PerformClick()
