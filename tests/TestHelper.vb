@@ -15,13 +15,16 @@ Friend Module TestHelper
     Friend Unexpected As New List(Of String)
     Friend BookPath As String
 
-    ''' Opens a fresh copy of the shipped workbook through Sub Main and waits for the main menu.
-    Friend Sub StartProgram()
+    ''' Opens a fresh copy of the shipped workbook (or the same book again) through Sub Main and waits
+    ''' for the main menu.
+    Friend Sub StartProgram(Optional reopen As Boolean = False)
         StopProgram()
-        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "kantan-" & Guid.NewGuid().ToString("N"))
-        IO.Directory.CreateDirectory(dir)
-        BookPath = IO.Path.Combine(dir, "かんたん出納帳.xlsx")
-        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "かんたん出納帳.xlsx"), BookPath)
+        If Not reopen Then
+            Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "kantan-" & Guid.NewGuid().ToString("N"))
+            IO.Directory.CreateDirectory(dir)
+            BookPath = IO.Path.Combine(dir, "かんたん出納帳.xlsx")
+            IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "かんたん出納帳.xlsx"), BookPath)
+        End If
         answers.Clear()
         Unexpected.Clear()
         InstMenuMain = Nothing
