@@ -28,6 +28,8 @@ Friend Module TestHelper
         answers.Clear()
         Unexpected.Clear()
         InstMenuMain = Nothing
+        TempMaster = False
+        TempConvert = False
         mainThread = New Thread(Sub() Program.Main(New String() {BookPath}))
         mainThread.SetApartmentState(ApartmentState.STA)
         mainThread.IsBackground = True
