@@ -22,6 +22,13 @@ Public Class SheetWindowTests
     Public Sub ClickTypeSaveAndReopen()
         Answer(Fill("TextBox1", "2026/04/20", "TextBox2", "3000", "CashButton1", "True"), Fill("AcctButton8", "True"))
         Click("Button2")
+        ' The window picks up the active sheet on its timer, as a user sees it appear.
+        Dim shown As Boolean
+        For k As Integer = 1 To 50
+            OnUi(Sub() shown = System.Windows.Forms.Application.OpenForms("SheetWindow").Text.EndsWith(WshtAccount))
+            If shown Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
         ' A click on row 11 makes it the row that 修正 opens.
         OnUi(Sub() Grid.CurrentCell = Grid.Rows(10).Cells(5))
         Dim caption As String = ""
