@@ -49,7 +49,11 @@ Friend Module TestHelper
     Friend Sub StopProgram()
         If mainThread Is Nothing Then Return
         Try
-            OnUi(Sub() InstMenuMain.Close())
+            ' Sub Main's process would end here and take Excel's window with it.
+            OnUi(Sub()
+                     MyApp.Visible = False
+                     InstMenuMain.Close()
+                 End Sub)
         Catch
         End Try
         mainThread.Join(10000)
