@@ -90,6 +90,7 @@ Public Class MasterTests
         Assert.True(InstMenuCnvM.Visible)
         Assert.Equal("マスター登録", InstMenuCnvM.Button1.Text)
         Assert.Equal("県補助金", Cell(WshtReplaceMaster, "C17"))
+        Assert.Equal("県からの活動補助金", Cell(WshtReplaceMaster, "E17"))
         Assert.Equal(XlSheetVisibility.xlSheetVisible, Visibility(SetRepAnnualRst))
         Answer(Ok())
         Menu(InstMenuCnvM, "Button1")
@@ -111,7 +112,7 @@ Public Class MasterTests
         Assert.Equal(48000.0, Cell(RepAnnualRst, "C16"))
         Assert.Equal(0.0, Cell(RepAnnualRst, "C19"))
         Assert.Equal(XlSheetVisibility.xlSheetVeryHidden, Visibility(WshtReplaceMaster))
-        ' The book is saved under the year's name beside the original, which stays as it was.
+        ' The book is saved under the year's name beside the original and opens as it was left.
         Dim saved As String = IO.Path.Combine(IO.Path.GetDirectoryName(BookPath), "【2027年度】かんたん出納帳.xlsx")
         Assert.True(IO.File.Exists(saved))
         BookPath = saved
@@ -165,6 +166,7 @@ Public Class MasterTests
         Assert.Equal(6.0, Cell(WshtNewMaster, "A18"))
         Assert.Equal(2000.0, Cell(WshtNewMaster, "S17"))
         Menu(InstMenuNewM, "Button3")
+        Assert.Equal(2.0, Cell(WshtNewMaster, "E18"))
         Assert.Equal({22.0, 25.0}, {"B7", "B8"}.Select(Function(a) CDbl(Cell(WshtNewMaster, a))))
         SetCells(WshtNewMaster, "E21", "国補助金", "F21", 123, "G21", 10000)
         Assert.Equal(3.0, Cell(WshtNewMaster, "E18"))
@@ -212,10 +214,11 @@ Public Class MasterTests
     <Fact>
     Public Sub CheckMasterRefusesEachKindOfErrorAndMarksItPink()
         Behind("ReplaceMaster_Click")
-        ' One at a time: a repeated item code, a revenue code not above the special codes, a
-        ' repeated account name, an item amount that is not a number. Each is mended again.
+        ' One at a time: a code repeated within an account and across accounts, an item code not
+        ' above the special codes, a repeated account name, an item amount that is not a number.
         Dim cases As (cell As String, bad As Object, good As Object, marked As String)() = {
-            ("F20", 121, 122, "F19 F20"), ("I17", 3, 13, "I17"), ("H21", "事務費", "予備費", "B21 H21"), ("G20", "五万", 50000, "G20")}
+            ("F20", 121, 122, "F19 F20"), ("I17", 121, 13, "F19 I17"), ("F19", 0, 121, "F19"),
+            ("H21", "事務費", "予備費", "B21 H21"), ("G20", "五万", 50000, "G20")}
         For Each c In cases
             SetCells(WshtNewMaster, c.cell, c.bad)
             Answer(Ok())
@@ -224,7 +227,7 @@ Public Class MasterTests
             Assert.All(c.marked.Split(" "c), Sub(a) Assert.Equal(Pink, Color(WshtNewMaster, a)))
             SetCells(WshtNewMaster, c.cell, c.good)
         Next
-        Assert.Equal(Enumerable.Repeat("Confirm", 4), Titles)
+        Assert.Equal(Enumerable.Repeat("Confirm", cases.Length), Titles)
         Assert.True(InstMenuNewM.Visible)
         ' Mended, the same master passes and the marks are gone.
         Menu(InstMenuNewM, "Button1")
