@@ -167,7 +167,6 @@ Partial Class InitForm
         'Accept
         '
         Me.Accept.BackColor = System.Drawing.Color.PapayaWhip
-        Me.Accept.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Accept.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.Accept.Font = New System.Drawing.Font("Yu Gothic UI", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
         Me.Accept.Location = New System.Drawing.Point(200, 262)

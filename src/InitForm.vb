@@ -18,9 +18,9 @@ Friend Class InitForm
     End Sub
 
     Private Sub Accept_Click(sender As Object, e As EventArgs) Handles Accept.Click
-        ' The button's DialogResult is applied before this handler runs; it is reset to None so
-        ' that the dialog stays open on the first box that is not a date or a whole number.
-        Me.DialogResult = DialogResult.None
+        ' The dialog stays open on the first box that is not a date or a whole number. As in
+        ' AccountForm, the button has no DialogResult of its own (under Mono a designer OK closes
+        ' the dialog even when the handler resets it to None); OK is set here.
         If Not IsDate(TextBox1.Text) Then
             TextBox1.Focus()
             Return

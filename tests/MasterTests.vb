@@ -238,19 +238,24 @@ Public Class MasterTests
 
     <Fact>
     Public Sub InitFormAndBalanceCheckRefuseBadInput()
-        Dim results As New List(Of DialogResult)
-        Answer(Sub(f)
-                   Find(f, "TextBox1").Text = "来年"
-                   CType(Find(f, "Accept"), Button).PerformClick()
-                   results.Add(f.DialogResult)
-                   Find(f, "TextBox1").Text = "2027/04/01"
-                   Find(f, "TextBox5").Text = "1.5"
-                   CType(Find(f, "Accept"), Button).PerformClick()
-                   results.Add(f.DialogResult)
-                   Fill("TextBox5", "0", "TextBox6", "0")(f)
-               End Sub)
+        ' After each wrong OK the dialog is looked at again once the dialog loop has run.
+        Dim stillOpen As New List(Of Boolean)
+        Dim wrongOk = Sub(f As Form, box As String, text As String, nextStep As Action)
+                          Find(f, box).Text = text
+                          CType(Find(f, "Accept"), Button).PerformClick()
+                          f.BeginInvoke(New MethodInvoker(Sub()
+                                                              stillOpen.Add(f.Visible)
+                                                              nextStep()
+                                                          End Sub))
+                      End Sub
+        Answer(Sub(f) wrongOk(f, "TextBox1", "来年",
+                              Sub() wrongOk(f, "TextBox2", "abc",
+                                            Sub()
+                                                Find(f, "TextBox1").Text = "2027/04/01"
+                                                Fill("TextBox2", "1", "TextBox5", "0", "TextBox6", "0")(f)
+                                            End Sub)))
         Behind("InitializeMaster_Click")
-        Assert.Equal("None,None", String.Join(",", results))
+        Assert.Equal({True, True}, stillOpen)
         ' Nothing carried forward: revenue 451,000 against expenditure 751,000 is refused.
         Answer(Ok())
         Menu(InstMenuNewM, "Button1")

@@ -423,7 +423,8 @@ Namespace NetOffice.ExcelApi
             Next
         End Sub
 
-        ''' <summary>Deletes whole rows or columns (others shift up); ClosedXML adjusts the references.</summary>
+        ''' <summary>Deletes whole rows or columns (others shift up); ClosedXML adjusts the references.
+        ''' Conditional formats and validations whose cells are all deleted go, as in Excel.</summary>
         Public Sub Delete(Optional Shift As Object = Nothing)
             If WholeRows Then
                 MarkDeletedReferences(True, R1, R2)
@@ -434,6 +435,8 @@ Namespace NetOffice.ExcelApi
             Else
                 XlRange().Delete(XLShiftDeletedCells.ShiftCellsUp)
             End If
+            Ws.ConditionalFormats.Remove(Function(cf) cf.Ranges.All(Function(x) Not x.RangeAddress.IsValid))
+            Ws.DataValidations.Delete(Function(dv) dv.Ranges.All(Function(x) Not x.RangeAddress.IsValid))
         End Sub
 
         ''' <summary>Sets the sheet's selection; ActiveCell becomes the top-left cell.</summary>
