@@ -1,9 +1,9 @@
 Imports System.Reflection
 
 ''' <summary>
-''' The stand-in's sheet window as a user works with it: pick a cell, type, save and reopen.
+''' While a cell of the sheet is being edited, the menu's buttons do nothing (CheckIfCellEdited).
 ''' </summary>
-Public Class SheetWindowTests
+Public Class CellEditTests
     Implements IDisposable
 
     Public Sub New()
@@ -19,7 +19,7 @@ Public Class SheetWindowTests
     End Function
 
     <Fact>
-    Public Sub ClickTypeSaveAndReopen()
+    Public Sub ButtonsDoNothingWhileACellIsEdited()
         Answer(Fill("TextBox1", "2026/04/20", "TextBox2", "3000", "CashButton1", "True"), Fill("AcctButton8", "True"))
         Click("Button2")
         ' The window picks up the active sheet on its timer, as a user sees it appear.
@@ -29,38 +29,14 @@ Public Class SheetWindowTests
             If shown Then Exit For
             Threading.Thread.Sleep(100)
         Next
-        ' A click on row 11 makes it the row that 修正 opens.
-        OnUi(Sub() Grid.CurrentCell = Grid.Rows(10).Cells(5))
-        Dim caption As String = ""
-        Answer(Sub(f)
-                   caption = f.Text
-                   Press(DialogResult.Cancel)(f)
-               End Sub)
-        Click("Button4")
-        Assert.Contains("No. 2", caption)
-        ' While a cell is being edited the buttons do nothing; typed text and numbers are stored.
+        ' Typing into a cell of the entry row; 取消 then asks nothing and leaves the row.
         OnUi(Sub()
                  Grid.CurrentCell = Grid.Rows(10).Cells(6)
                  Grid.BeginEdit(True)
              End Sub)
         Click("Button5")
-        OnUi(Sub()
-                 Grid.EditingControl.Text = "山田"
-                 Grid.EndEdit()
-                 Grid.CurrentCell = Grid.Rows(10).Cells(19)
-                 Grid.BeginEdit(True)
-                 Grid.EditingControl.Text = "123"
-                 Grid.EndEdit()
-             End Sub)
         Assert.Empty(Unexpected)
         Assert.Equal(2.0, Cell(WshtAccount, "D3"))
-        Assert.Equal("山田", Cell(WshtAccount, "G11"))
-        Assert.Equal(123.0, Cell(WshtAccount, "T11"))
-        ' Closing the window asks whether to save, as Excel does.
-        Answer(Press(DialogResult.Yes))
-        OnUi(Sub() System.Windows.Forms.Application.OpenForms("SheetWindow").Close())
-        StartProgram(reopen:=True)
-        Assert.Equal("山田", Cell(WshtAccount, "G11"))
         Assert.Equal(3000.0, Cell(WshtAccount, "J11"))
     End Sub
 

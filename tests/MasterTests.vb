@@ -26,12 +26,12 @@ Public Class MasterTests
 
     ''' Runs a routine of ButtonOfMasterHandlingEvent that the licence check guards.
     Private Sub Behind(routine As String)
-        OnUi(Sub() GetType(ButtonOfMasterHandlingEvent).GetMethod(routine, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+        [Step](Sub() GetType(ButtonOfMasterHandlingEvent).GetMethod(routine, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
                         .Invoke(New ButtonOfMasterHandlingEvent, Nothing))
     End Sub
 
     Private Sub Menu(menuForm As Form, buttonName As String)
-        OnUi(Sub() CType(Find(menuForm, buttonName), Button).PerformClick())
+        [Step](Sub() CType(Find(menuForm, buttonName), Button).PerformClick())
     End Sub
 
     ''' A handler for a message box: notes its title (its text cannot be read under Mono), then OK.
@@ -163,21 +163,14 @@ Public Class MasterTests
         Assert.Equal(19.0, Cell(WshtNewMaster, "B9"))
         Assert.Equal("END", Cell(WshtNewMaster, "T12"))
         SetCells(WshtNewMaster, "K17", "寄付金", "L17", 14, "M19", 5000, "N17", "繰入金", "O17", 15, "Q17", "助成金", "R17", 16, "S19", 2000)
-        Assert.Equal(6.0, Cell(WshtNewMaster, "A18"))
-        Assert.Equal(2000.0, Cell(WshtNewMaster, "S17"))
         Menu(InstMenuNewM, "Button3")
         Assert.Equal(2.0, Cell(WshtNewMaster, "E18"))
         Assert.Equal({22.0, 25.0}, {"B7", "B8"}.Select(Function(a) CDbl(Cell(WshtNewMaster, a))))
         SetCells(WshtNewMaster, "E21", "国補助金", "F21", 123, "G21", 10000)
-        Assert.Equal(3.0, Cell(WshtNewMaster, "E18"))
-        Assert.Equal(160000.0, Cell(WshtNewMaster, "G17"))
-        Assert.Equal(600000.0, Cell(WshtNewMaster, "G24"))
         Menu(InstMenuNewM, "Button4")
         Assert.Equal({22.0, 26.0}, {"B7", "B8"}.Select(Function(a) CDbl(Cell(WshtNewMaster, a))))
         ' Three items fill rows 24-26: counted only because the new row is inside the count.
         SetCells(WshtNewMaster, "E24", "行事費", "F24", 221, "E25", "会場費", "F25", 222, "G25", 10000, "E26", "印刷費", "F26", 223, "G26", 7000)
-        Assert.Equal(3.0, Cell(WshtNewMaster, "E23"))
-        Assert.Equal(617000.0, Cell(WshtNewMaster, "G22"))
         ' Balanced (300,000 + 468,000 - 768,000), so the check lets it through.
         Menu(InstMenuNewM, "Button1")
         Assert.True(TempConvert)

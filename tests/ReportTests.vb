@@ -64,7 +64,7 @@ Public Class ReportTests
         Dim values As New List(Of Object)
         OnUi(Sub()
                  Dim wb As Workbook = MyApp.Workbooks.Open(IO.Path.Combine(OutDir, name & Today.ToString("yyyyMMdd") & ".xlsx"))
-                 values.Add(String.Join("|", wb.Sheets.Cast(Of Worksheet).Select(Function(s) s.Name)))
+                 values.Add(String.Join("|", Enumerable.Range(1, wb.Sheets.Count).Select(Function(i) CType(wb.Sheets(i), Worksheet).Name)))
                  For Each c As String In cells
                      Dim p() As String = c.Split("!"c)
                      values.Add(CType(wb.Sheets(p(0)), Worksheet).Range(p(1)).Value)

@@ -9,6 +9,7 @@ Imports System.Threading
 Friend Module TestHelper
 
     Private mainThread As Thread
+    Private uiThreadControl As Control     ' keeps its handle from the start, unlike a form
     Private answers As New Queue(Of Action(Of Form))
     Private answeredForm As Form
     Private waitedTicks As Integer
@@ -30,7 +31,11 @@ Friend Module TestHelper
         InstMenuMain = Nothing
         TempMaster = False
         TempConvert = False
-        mainThread = New Thread(Sub() Program.Main(New String() {BookPath}))
+        mainThread = New Thread(Sub()
+                                    uiThreadControl = New Control()
+                                    uiThreadControl.Handle.ToString()
+                                    Program.Main(New String() {BookPath})
+                                End Sub)
         mainThread.SetApartmentState(ApartmentState.STA)
         mainThread.IsBackground = True
         mainThread.Start()
@@ -60,16 +65,17 @@ Friend Module TestHelper
         mainThread = Nothing
     End Sub
 
-    ''' Runs the step on the program's UI thread and hands back its exception.
+    ''' Runs the step on the program's UI thread and hands back its exception. (Mono runs an Invoke on
+    ''' the calling thread whenever its target has no handle at that moment, as a form can have none.)
     Friend Sub OnUi(action As Action)
         Dim err As Exception = Nothing
-        InstMenuMain.Invoke(New MethodInvoker(Sub()
-                                                  Try
-                                                      action()
-                                                  Catch ex As Exception
-                                                      err = ex
-                                                  End Try
-                                              End Sub))
+        uiThreadControl.Invoke(New MethodInvoker(Sub()
+                                                     Try
+                                                         action()
+                                                     Catch ex As Exception
+                                                         err = ex
+                                                     End Try
+                                                 End Sub))
         If err IsNot Nothing Then Throw New Exception(err.Message, err)
     End Sub
 
@@ -80,25 +86,34 @@ Friend Module TestHelper
         Next
     End Sub
 
+    ''' A dialog with no answer left, or one still open 3 seconds after its answer, is noted in
+    ''' Unexpected and cancelled.
     Private Sub AnswerDialog(sender As Object, e As EventArgs)
         Dim top As Form = Nothing
         For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
             If f.Visible AndAlso f.Modal Then top = f
+
         Next
-        If top Is Nothing OrElse top Is answeredForm Then
-            If top Is Nothing Then answeredForm = Nothing
+        If top Is Nothing Then
+            answeredForm = Nothing
             waitedTicks = 0
-            Return
-        End If
-        If answers.Count > 0 Then
+        ElseIf top IsNot answeredForm AndAlso answers.Count > 0 Then
             answeredForm = top
+            waitedTicks = 0
             Dim handler As Action(Of Form) = answers.Dequeue()
-            top.BeginInvoke(New MethodInvoker(Sub() handler(top)))
+            top.BeginInvoke(New MethodInvoker(Sub()
+                                                  Try
+                                                      handler(top)
+                                                  Catch ex As Exception
+                                                      Unexpected.Add(top.Text & ": " & ex.Message)
+                                                  End Try
+                                              End Sub))
         Else
             waitedTicks += 1
             If waitedTicks > 30 Then
                 Unexpected.Add(top.Text & ": " & FormText(top))
                 answeredForm = top
+                waitedTicks = 0
                 top.DialogResult = DialogResult.Cancel
             End If
         End If
@@ -162,8 +177,16 @@ Friend Module TestHelper
 
     ''' Clicks a button of the main menu and waits until its work and its dialogs are done.
     Friend Sub Click(buttonName As String)
-        OnUi(Sub() CType(Find(InstMenuMain, buttonName), Button).PerformClick())
+        [Step](Sub() CType(Find(InstMenuMain, buttonName), Button).PerformClick())
+    End Sub
+
+    ''' Runs a user's step on the UI thread; it fails when a dialog answered for it never appeared.
+    Friend Sub [Step](action As Action)
+        OnUi(action)
         answeredForm = Nothing
+        Dim left As Integer = answers.Count
+        answers.Clear()
+        Assert.True(left = 0, left & " dialog answer(s) left unused: a dialog did not appear")
     End Sub
 
     ''' The value of a ledger cell, read through the stand-in.

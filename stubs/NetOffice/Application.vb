@@ -38,10 +38,7 @@ Namespace NetOffice.ExcelApi
         End Property
 
         ''' <summary>Setting it (to 0) forgets the range held by Range.Copy().</summary>
-        Public Property CutCopyMode As Object
-            Get
-                Return If(Clipboard Is Nothing, 0, 1)
-            End Get
+        Public WriteOnly Property CutCopyMode As Object
             Set(value As Object)
                 Clipboard = Nothing
             End Set
@@ -53,13 +50,13 @@ Namespace NetOffice.ExcelApi
             End Get
         End Property
 
-        Public ReadOnly Property ActiveWorkbook As Workbook
+        Friend ReadOnly Property ActiveWorkbook As Workbook
             Get
                 Return ActiveBook
             End Get
         End Property
 
-        Public ReadOnly Property ActiveSheet As Worksheet
+        Friend ReadOnly Property ActiveSheet As Worksheet
             Get
                 If ActiveBook Is Nothing Then Return Nothing
                 Return ActiveBook.ActiveWorksheet
@@ -97,14 +94,6 @@ Namespace NetOffice.ExcelApi
             Return Nothing
         End Function
 
-        Public Sub Quit()
-            Visible = False
-            Books.Clear()
-            ActiveBook = Nothing
-        End Sub
-
-        Public Sub Dispose()
-        End Sub
     End Class
 
     Public Class Application
@@ -113,7 +102,6 @@ Namespace NetOffice.ExcelApi
 
     ''' <summary>The open books.</summary>
     Public Class Workbooks
-        Implements IEnumerable
         Private ReadOnly App As _Application
 
         Friend Sub New(app As _Application)
@@ -139,25 +127,12 @@ Namespace NetOffice.ExcelApi
             End Get
         End Property
 
-        ''' <summary>By 1-based position or by name (case-insensitive).</summary>
+        ''' <summary>By 1-based position.</summary>
         Default Public ReadOnly Property Item(Index As Object) As Workbook
             Get
-                If TypeOf Index Is String Then
-                    For Each b As Workbook In App.Books
-                        If String.Equals(b.Name, CStr(Index), StringComparison.OrdinalIgnoreCase) Then Return b
-                    Next
-                    Throw New ArgumentException("No open book " & CStr(Index))
-                End If
                 Return App.Books(CInt(Index) - 1)
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return App.Books.ToArray().GetEnumerator()
-        End Function
-
-        Public Sub Dispose()
-        End Sub
     End Class
 
     ''' <summary>The window of the active book: its scroll position and visible rows.</summary>
@@ -189,9 +164,6 @@ Namespace NetOffice.ExcelApi
                 Return New Range(ws, ScrollRow, 1, ScrollRow + Math.Max(VisibleRowCount, 1) - 1, 26)
             End Get
         End Property
-
-        Public Sub Dispose()
-        End Sub
     End Class
 
     ''' <summary>Match and Max on cell values.</summary>

@@ -24,54 +24,39 @@ Namespace NetOffice.ExcelApi
 
     ''' <summary>The font of a range or of a conditional format.</summary>
     Public Class CellFont
-        Private ReadOnly Target As Func(Of Boolean, IXLFont)   ' True for writing
+        Private ReadOnly Target As Func(Of IXLFont)
 
-        Friend Sub New(target As Func(Of Boolean, IXLFont))
+        Friend Sub New(target As Func(Of IXLFont))
             Me.Target = target
         End Sub
 
-        Public Property Bold As Object
-            Get
-                Return Target(False).Bold
-            End Get
+        Public WriteOnly Property Bold As Object
             Set(value As Object)
-                Target(True).Bold = CBool(value)
+                Target().Bold = CBool(value)
             End Set
         End Property
 
-        Public Property Size As Object
-            Get
-                Return Target(False).FontSize
-            End Get
+        Public WriteOnly Property Size As Object
             Set(value As Object)
-                Target(True).FontSize = CDbl(value)
+                Target().FontSize = CDbl(value)
             End Set
         End Property
 
-        Public Property Name As Object
-            Get
-                Return Target(False).FontName
-            End Get
+        Public WriteOnly Property Name As Object
             Set(value As Object)
-                Target(True).FontName = CStr(value)
+                Target().FontName = CStr(value)
             End Set
         End Property
 
-        Public Property Color As Object
-            Get
-                Return FromXl(Target(False).FontColor)
-            End Get
+        Public WriteOnly Property Color As Object
             Set(value As Object)
-                Target(True).FontColor = ToXl(value)
+                Target().FontColor = ToXl(value)
             End Set
         End Property
 
-        Public Property Strikethrough As Object
-            Get
-                Return Target(False).Strikethrough
-            End Get
+        Public WriteOnly Property Strikethrough As Object
             Set(value As Object)
-                Target(True).Strikethrough = CBool(value)
+                Target().Strikethrough = CBool(value)
             End Set
         End Property
 
@@ -100,10 +85,7 @@ Namespace NetOffice.ExcelApi
             End Set
         End Property
 
-        Public Property ColorIndex As Object
-            Get
-                Return If(Rng.Ws.Cell(Rng.R1, Rng.C1).Style.Fill.PatternType = XLFillPatternValues.None, XlColorIndex.xlColorIndexNone, 0)
-            End Get
+        Public WriteOnly Property ColorIndex As Object
             Set(value As Object)
                 If CInt(value) = XlColorIndex.xlColorIndexNone Then Rng.Style().Fill.SetPatternType(XLFillPatternValues.None).Fill.SetBackgroundColor(XLColor.NoColor)
             End Set
@@ -125,26 +107,12 @@ Namespace NetOffice.ExcelApi
         End Property
 
         ''' <summary>True or xlContinuous: thin lines on all edges of every cell; xlLineStyleNone removes them.</summary>
-        Public Property LineStyle As Object
-            Get
-                Return Enums.XlLineStyle.xlContinuous
-            End Get
+        Public WriteOnly Property LineStyle As Object
             Set(value As Object)
                 Dim b As XLBorderStyleValues = If(TypeOf value Is Boolean AndAlso Not CBool(value) OrElse CInt(value) = Enums.XlLineStyle.xlLineStyleNone,
                                                   XLBorderStyleValues.None, XLBorderStyleValues.Thin)
                 Dim s As IXLStyle = Rng.Style()
                 s.Border.LeftBorder = b : s.Border.RightBorder = b : s.Border.TopBorder = b : s.Border.BottomBorder = b
-            End Set
-        End Property
-
-        Public Property Weight As Object
-            Get
-                Return XlBorderWeight.xlThin
-            End Get
-            Set(value As Object)
-                For Each i As XlBordersIndex In {XlBordersIndex.xlEdgeLeft, XlBordersIndex.xlEdgeTop, XlBordersIndex.xlEdgeBottom, XlBordersIndex.xlEdgeRight}
-                    Item(i).Weight = value
-                Next
             End Set
         End Property
     End Class
@@ -170,11 +138,6 @@ Namespace NetOffice.ExcelApi
                         Part(r.R1, r.C1, r.R2 - 1, r.C2).BottomBorder = b
                         Part(r.R1 + 1, r.C1, r.R2, r.C2).TopBorder = b
                     End If
-                Case XlBordersIndex.xlInsideVertical
-                    If r.C2 > r.C1 Then
-                        Part(r.R1, r.C1, r.R2, r.C2 - 1).RightBorder = b
-                        Part(r.R1, r.C1 + 1, r.R2, r.C2).LeftBorder = b
-                    End If
             End Select
         End Sub
 
@@ -182,24 +145,13 @@ Namespace NetOffice.ExcelApi
             Return New Range(Rng.Sheet, r1, c1, r2, c2).Style().Border
         End Function
 
-        Public Property Weight As Object
-            Get
-                Return XlBorderWeight.xlThin
-            End Get
+        Public WriteOnly Property Weight As Object
             Set(value As Object)
-                Select Case CInt(value)
-                    Case XlBorderWeight.xlMedium : Apply(XLBorderStyleValues.Medium)
-                    Case XlBorderWeight.xlThick : Apply(XLBorderStyleValues.Thick)
-                    Case XlBorderWeight.xlHairline : Apply(XLBorderStyleValues.Hair)
-                    Case Else : Apply(XLBorderStyleValues.Thin)
-                End Select
+                Apply(If(CInt(value) = XlBorderWeight.xlMedium, XLBorderStyleValues.Medium, XLBorderStyleValues.Thin))
             End Set
         End Property
 
-        Public Property LineStyle As Object
-            Get
-                Return Enums.XlLineStyle.xlContinuous
-            End Get
+        Public WriteOnly Property LineStyle As Object
             Set(value As Object)
                 Apply(If(CInt(value) = Enums.XlLineStyle.xlLineStyleNone, XLBorderStyleValues.None, XLBorderStyleValues.Thin))
             End Set
@@ -236,22 +188,13 @@ Namespace NetOffice.ExcelApi
                             Optional Formula1 As Object = Nothing, Optional Formula2 As Object = Nothing) As FormatCondition
             Dim f As String = CStr(Formula1)     ' "=..." is a formula for ClosedXML too
             Dim cf As IXLConditionalFormat = Rng.XlRange().AddConditionalFormat()
-            If Type = XlFormatConditionType.xlExpression Then
-                cf.WhenIsTrue(f)
-            ElseIf [Operator] IsNot Nothing AndAlso CInt([Operator]) = XlFormatConditionOperator.xlNotEqual Then
-                cf.WhenNotEquals(f)
-            Else
-                cf.WhenEquals(f)
-            End If
+            cf.WhenEquals(f)
             Return New FormatCondition(Rng.Ws, cf)
         End Function
 
         Public Sub Delete()
             Dim gone As List(Of IXLConditionalFormat) = Mine()
             Rng.Ws.ConditionalFormats.Remove(Function(cf) gone.Contains(cf))
-        End Sub
-
-        Public Sub Dispose()
         End Sub
     End Class
 
@@ -275,14 +218,11 @@ Namespace NetOffice.ExcelApi
 
         Public ReadOnly Property Font As CellFont
             Get
-                Return New CellFont(Function(write) Cf.Style.Font)
+                Return New CellFont(Function() Cf.Style.Font)
             End Get
         End Property
 
-        Public Property StopIfTrue As Boolean
-            Get
-                Return Cf.StopIfTrue
-            End Get
+        Public WriteOnly Property StopIfTrue As Boolean
             Set(value As Boolean)
                 Cf.SetStopIfTrue(value)
             End Set
@@ -309,7 +249,6 @@ Namespace NetOffice.ExcelApi
             Dim dv As IXLDataValidation = Rng.XlRange().CreateDataValidation()
             dv.List(CStr(Formula1).TrimStart("="c), True)
             If AlertStyle IsNot Nothing AndAlso CInt(AlertStyle) = XlDVAlertStyle.xlValidAlertWarning Then dv.ErrorStyle = XLErrorStyle.Warning
-            If AlertStyle IsNot Nothing AndAlso CInt(AlertStyle) = XlDVAlertStyle.xlValidAlertInformation Then dv.ErrorStyle = XLErrorStyle.Information
         End Sub
     End Class
 

@@ -28,11 +28,6 @@ Namespace NetOffice.ExcelApi
         Friend Shared Function FromText(text As String) As FormulaError
             Return New FormulaError(Codes(Array.IndexOf(Texts, text.ToUpperInvariant())))
         End Function
-
-        Public Overrides Function ToString() As String
-            Dim i = Array.IndexOf(Codes, Code)
-            Return If(i < 0, "#VALUE!", Texts(i))
-        End Function
     End Class
 
     ''' <summary>Computes formula cells as Excel does.</summary>
@@ -50,7 +45,7 @@ Namespace NetOffice.ExcelApi
         Private curRow, curCol As Integer
 
         ''' <summary>Computed value of the formula cell (row, col) of sheet: Nothing for empty, Double, String, Boolean, or a FormulaError.</summary>
-        Public Shared Function CellValue(sheet As IXLWorksheet, row As Integer, col As Integer) As Object
+        Friend Shared Function CellValue(sheet As IXLWorksheet, row As Integer, col As Integer) As Object
             Return New FormulaEvaluator(sheet.Workbook).Value(sheet, row, col)
         End Function
 

@@ -47,47 +47,32 @@ Namespace NetOffice.ExcelApi
             Throw New ArgumentException("No pivot field " & CStr(Index))
         End Function
 
-        Public Property TableStyle2 As Object
-            Get
-                Return Pt.Theme.ToString()
-            End Get
+        Public WriteOnly Property TableStyle2 As Object
             Set(value As Object)
                 Dim t As XLPivotTableTheme
                 If [Enum].TryParse(CStr(value), t) Then Pt.Theme = t
             End Set
         End Property
 
-        Public Property ShowTableStyleRowStripes As Boolean
-            Get
-                Return Pt.ShowRowStripes
-            End Get
+        Public WriteOnly Property ShowTableStyleRowStripes As Boolean
             Set(value As Boolean)
                 Pt.ShowRowStripes = value
             End Set
         End Property
 
-        Public Property ShowTableStyleColumnStripes As Boolean
-            Get
-                Return Pt.ShowColumnStripes
-            End Get
+        Public WriteOnly Property ShowTableStyleColumnStripes As Boolean
             Set(value As Boolean)
                 Pt.ShowColumnStripes = value
             End Set
         End Property
 
-        Public Property CompactLayoutColumnHeader As String
-            Get
-                Return Pt.ColumnHeaderCaption
-            End Get
+        Public WriteOnly Property CompactLayoutColumnHeader As String
             Set(value As String)
                 Pt.ColumnHeaderCaption = value
             End Set
         End Property
 
-        Public Property CompactLayoutRowHeader As String
-            Get
-                Return Pt.RowHeaderCaption
-            End Get
+        Public WriteOnly Property CompactLayoutRowHeader As String
             Set(value As String)
                 Pt.RowHeaderCaption = value
             End Set
@@ -106,33 +91,23 @@ Namespace NetOffice.ExcelApi
             Me.Table = table : Me.Name = name
         End Sub
 
-        Public Property Orientation As XlPivotFieldOrientation
-            Get
-                Return XlPivotFieldOrientation.xlHidden
-            End Get
+        Public WriteOnly Property Orientation As XlPivotFieldOrientation
             Set(value As XlPivotFieldOrientation)
                 Select Case value
                     Case XlPivotFieldOrientation.xlRowField : Table.Pt.RowLabels.Add(Name)
                     Case XlPivotFieldOrientation.xlColumnField : Table.Pt.ColumnLabels.Add(Name)
-                    Case XlPivotFieldOrientation.xlPageField : Table.Pt.ReportFilters.Add(Name)
                     Case XlPivotFieldOrientation.xlDataField : Val = Table.Pt.Values.Add(Name)
                 End Select
             End Set
         End Property
 
-        Public Property [Function] As XlConsolidationFunction
-            Get
-                Return XlConsolidationFunction.xlSum
-            End Get
+        Public WriteOnly Property [Function] As XlConsolidationFunction
             Set(value As XlConsolidationFunction)
-                If Val IsNot Nothing Then Val.SummaryFormula = If(value = XlConsolidationFunction.xlCount, XLPivotSummary.Count, XLPivotSummary.Sum)
+                If Val IsNot Nothing Then Val.SummaryFormula = XLPivotSummary.Sum
             End Set
         End Property
 
-        Public Property NumberFormat As String
-            Get
-                Return If(Val Is Nothing, "", Val.NumberFormat.Format)
-            End Get
+        Public WriteOnly Property NumberFormat As String
             Set(value As String)
                 If Val IsNot Nothing Then Val.NumberFormat.Format = value
             End Set

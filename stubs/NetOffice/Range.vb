@@ -184,7 +184,8 @@ Namespace NetOffice.ExcelApi
 
         ' ---- values ----
 
-        ''' <summary>The value of one cell as Excel gives it (see netoffice.md §7).</summary>
+        ''' <summary>The value of one cell as Excel gives it: Nothing when empty, Double, String, Boolean, a Date
+        ''' for a number in a date format, an error as its Integer code.</summary>
         Friend Shared Function CellValue(ws As IXLWorksheet, r As Integer, c As Integer) As Object
             Dim cell As IXLCell = ws.Cell(r, c)
             Dim v As Object
@@ -300,7 +301,8 @@ Namespace NetOffice.ExcelApi
             Return XlRange().CellsUsed(XLCellsUsedOptions.Contents).ToList()
         End Function
 
-        ''' <summary>Writes one value as if typed (netoffice.md §7, Value semantics, Set).</summary>
+        ''' <summary>Writes one value as if typed: text that reads as a number, TRUE/FALSE or a date becomes one
+        ''' (not in a text-formatted cell; a leading ' keeps text), "" or Nothing empties the cell.</summary>
         Friend Shared Sub SetCellValue(cell As IXLCell, v As Object)
             If TypeOf v Is Range Then v = CType(v, Range).Value
             If v Is Nothing OrElse TypeOf v Is DBNull Then
@@ -471,30 +473,20 @@ Namespace NetOffice.ExcelApi
 
         ' ---- formats ----
 
-        Public Property Locked As Object
-            Get
-                Return FirstStyle().Protection.Locked
-            End Get
+        Public WriteOnly Property Locked As Object
             Set(value As Object)
                 Style().Protection.Locked = CBool(value)
             End Set
         End Property
 
-        Public Property FormulaHidden As Object
-            Get
-                Return FirstStyle().Protection.Hidden
-            End Get
+        Public WriteOnly Property FormulaHidden As Object
             Set(value As Object)
                 Style().Protection.Hidden = CBool(value)
             End Set
         End Property
 
         ''' <summary>Hidden flag of the rows (or columns for a Columns range).</summary>
-        Public Property Hidden As Object
-            Get
-                If Kind = KindColumns OrElse (WholeColumns AndAlso Not WholeRows) Then Return Ws.Column(C1).IsHidden
-                Return Ws.Row(R1).IsHidden
-            End Get
+        Public WriteOnly Property Hidden As Object
             Set(value As Object)
                 If Kind = KindColumns OrElse (WholeColumns AndAlso Not WholeRows) Then
                     If CBool(value) Then Ws.Columns(C1, C2).Hide() Else Ws.Columns(C1, C2).Unhide()
@@ -504,43 +496,30 @@ Namespace NetOffice.ExcelApi
             End Set
         End Property
 
-        Public Property RowHeight As Object
-            Get
-                Return Ws.Row(R1).Height
-            End Get
+        Public WriteOnly Property RowHeight As Object
             Set(value As Object)
                 Ws.Rows(R1, R2).Height = CDbl(value)
             End Set
         End Property
 
-        Public Property ColumnWidth As Object
-            Get
-                Return Ws.Column(C1).Width
-            End Get
+        Public WriteOnly Property ColumnWidth As Object
             Set(value As Object)
                 Ws.Columns(C1, C2).Width = CDbl(value)
             End Set
         End Property
 
-        Public Property HorizontalAlignment As Object
-            Get
-                Return XlHAlign.xlHAlignGeneral
-            End Get
+        Public WriteOnly Property HorizontalAlignment As Object
             Set(value As Object)
                 Dim a As XLAlignmentHorizontalValues = XLAlignmentHorizontalValues.General
                 Select Case CInt(value)
                     Case XlHAlign.xlHAlignCenter : a = XLAlignmentHorizontalValues.Center
                     Case XlHAlign.xlHAlignLeft : a = XLAlignmentHorizontalValues.Left
-                    Case XlHAlign.xlHAlignRight : a = XLAlignmentHorizontalValues.Right
                 End Select
                 Style().Alignment.Horizontal = a
             End Set
         End Property
 
-        Public Property IndentLevel As Object
-            Get
-                Return FirstStyle().Alignment.Indent
-            End Get
+        Public WriteOnly Property IndentLevel As Object
             Set(value As Object)
                 Dim h As XLAlignmentHorizontalValues = FirstStyle().Alignment.Horizontal
                 Dim st As IXLStyle = Style()
@@ -551,28 +530,19 @@ Namespace NetOffice.ExcelApi
             End Set
         End Property
 
-        Public Property ShrinkToFit As Object
-            Get
-                Return FirstStyle().Alignment.ShrinkToFit
-            End Get
+        Public WriteOnly Property ShrinkToFit As Object
             Set(value As Object)
                 Style().Alignment.ShrinkToFit = CBool(value)
             End Set
         End Property
 
-        Public Property NumberFormat As Object
-            Get
-                Return Ws.Cell(R1, C1).Style.NumberFormat.Format
-            End Get
+        Public WriteOnly Property NumberFormat As Object
             Set(value As Object)
                 Style().NumberFormat.Format = CStr(value)
             End Set
         End Property
 
-        Public Property NumberFormatLocal As Object
-            Get
-                Return NumberFormat
-            End Get
+        Public WriteOnly Property NumberFormatLocal As Object
             Set(value As Object)
                 NumberFormat = value
             End Set
@@ -580,7 +550,7 @@ Namespace NetOffice.ExcelApi
 
         Public ReadOnly Property Font As CellFont
             Get
-                Return New CellFont(Function(write) If(write, Style(), FirstStyle()).Font)
+                Return New CellFont(Function() Style().Font)
             End Get
         End Property
 

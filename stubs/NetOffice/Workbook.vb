@@ -74,12 +74,6 @@ Namespace NetOffice.ExcelApi
             End Get
         End Property
 
-        Public ReadOnly Property FullName As String
-            Get
-                Return If(FilePath Is Nothing, NewName, FilePath)
-            End Get
-        End Property
-
         ''' <summary>A path as the program builds it ("\" separators) made usable here.</summary>
         Friend Shared Function LocalPath(p As String) As String
             Return If(IO.Path.DirectorySeparatorChar = "/"c, p.Replace("\"c, "/"c), p)
@@ -108,10 +102,6 @@ Namespace NetOffice.ExcelApi
             End If
             App.Books.Remove(CType(Me, Workbook))
             If App.ActiveBook Is Me Then App.ActiveBook = App.Books.LastOrDefault()
-        End Sub
-
-        Public Sub Activate()
-            App.ActiveBook = CType(Me, Workbook)
         End Sub
 
         Public ReadOnly Property Styles As Styles
@@ -152,7 +142,6 @@ Namespace NetOffice.ExcelApi
 
     ''' <summary>The sheets of a book in tab order (hidden ones included).</summary>
     Public Class Sheets
-        Implements IEnumerable
         Private ReadOnly Book As _Workbook
 
         Friend Sub New(book As _Workbook)
@@ -178,17 +167,10 @@ Namespace NetOffice.ExcelApi
             End Get
         End Property
 
-        ''' <summary>A new empty sheet named SheetN, before Before or after After (default: before the active sheet).</summary>
+        ''' <summary>A new empty sheet named SheetN after After.</summary>
         Public Function Add(Optional Before As Object = Nothing, Optional After As Object = Nothing,
                             Optional Count As Object = Nothing, Optional Type As Object = Nothing) As Object
-            Dim pos As Integer
-            If After IsNot Nothing Then
-                pos = CType(After, Worksheet).Ws.Position + 1
-            ElseIf Before IsNot Nothing Then
-                pos = CType(Before, Worksheet).Ws.Position
-            Else
-                pos = Book.ActiveWorksheet.Ws.Position
-            End If
+            Dim pos As Integer = CType(After, Worksheet).Ws.Position + 1
             Dim n As Integer = Book.Xl.Worksheets.Count
             Dim name As String
             Do
@@ -199,13 +181,6 @@ Namespace NetOffice.ExcelApi
             Book.ActiveWs = ws
             Return Book.Wrap(ws)
         End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Book.Xl.Worksheets.Select(Function(w) Book.Wrap(w)).ToArray().GetEnumerator()
-        End Function
-
-        Public Sub Dispose()
-        End Sub
     End Class
 
 End Namespace

@@ -34,18 +34,10 @@ Namespace NetOffice.ExcelApi
 
         Public Property Visible As XlSheetVisibility
             Get
-                Select Case Ws.Visibility
-                    Case XLWorksheetVisibility.Hidden : Return XlSheetVisibility.xlSheetHidden
-                    Case XLWorksheetVisibility.VeryHidden : Return XlSheetVisibility.xlSheetVeryHidden
-                    Case Else : Return XlSheetVisibility.xlSheetVisible
-                End Select
+                Return If(Ws.Visibility = XLWorksheetVisibility.Visible, XlSheetVisibility.xlSheetVisible, XlSheetVisibility.xlSheetVeryHidden)
             End Get
             Set(value As XlSheetVisibility)
-                Select Case value
-                    Case XlSheetVisibility.xlSheetHidden : Ws.Visibility = XLWorksheetVisibility.Hidden
-                    Case XlSheetVisibility.xlSheetVeryHidden : Ws.Visibility = XLWorksheetVisibility.VeryHidden
-                    Case Else : Ws.Visibility = XLWorksheetVisibility.Visible
-                End Select
+                Ws.Visibility = If(value = XlSheetVisibility.xlSheetVeryHidden, XLWorksheetVisibility.VeryHidden, XLWorksheetVisibility.Visible)
             End Set
         End Property
 
@@ -199,28 +191,19 @@ Namespace NetOffice.ExcelApi
             Me.Ws = ws
         End Sub
 
-        Public Property PrintArea As String
-            Get
-                Return String.Join(",", Ws.PageSetup.PrintAreas.Select(Function(a) a.RangeAddress.ToStringRelative()))
-            End Get
+        Public WriteOnly Property PrintArea As String
             Set(value As String)
                 Ws.PageSetup.PrintAreas.Clear()
                 If value <> "" Then Ws.PageSetup.PrintAreas.Add(value)
             End Set
         End Property
 
-        Public Property CenterHeader As String
-            Get
-                Return Ws.PageSetup.Header.Center.GetText(XLHFOccurrence.AllPages)
-            End Get
+        Public WriteOnly Property CenterHeader As String
             Set(value As String)
                 Ws.PageSetup.Header.Center.Clear()
                 Ws.PageSetup.Header.Center.AddText(value)
             End Set
         End Property
-
-        Public Sub Dispose()
-        End Sub
     End Class
 
     ''' <summary>The sheet's sort keys and block; Apply reorders the rows.</summary>
@@ -252,12 +235,7 @@ Namespace NetOffice.ExcelApi
 
         ''' <summary>Stable ascending sort of the block's rows by the keys (see Range.SortRows).</summary>
         Public Sub Apply()
-            Dim r As Range = Block
-            If Header = XlYesNoGuess.xlYes Then r = New Range(Sheet, r.R1 + 1, r.C1, r.R2, r.C2)
-            r.SortRows(Keys)
-        End Sub
-
-        Public Sub Dispose()
+            Block.SortRows(Keys)
         End Sub
     End Class
 
@@ -278,12 +256,6 @@ Namespace NetOffice.ExcelApi
             Owner.Keys.Add(Key.Column)
             Return New SortField()
         End Function
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Owner.Keys.Count
-            End Get
-        End Property
     End Class
 
     Public Class SortField
@@ -293,7 +265,6 @@ Namespace NetOffice.ExcelApi
 
     ''' <summary>Shapes are kept in memory per sheet (ClosedXML drops drawings); they are not saved.</summary>
     Public Class Shapes
-        Implements IEnumerable
         Private ReadOnly Sheet As Worksheet
 
         Friend Sub New(sheet As Worksheet)
@@ -317,10 +288,6 @@ Namespace NetOffice.ExcelApi
             Dim s As New Shape(Sheet, "TextBox " & (Sheet.ShapeList.Count + 1))
             Sheet.ShapeList.Add(s)
             Return s
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Sheet.ShapeList.ToArray().GetEnumerator()
         End Function
     End Class
 
