@@ -33,7 +33,7 @@ Friend Module TestHelper
         TempConvert = False
         mainThread = New Thread(Sub()
                                     uiThreadControl = New Control()
-                                    uiThreadControl.Handle.ToString()
+                                    uiThreadControl.Handle.ToString()     ' reading Handle creates it on this thread
                                     Program.Main(New String() {BookPath})
                                 End Sub)
         mainThread.SetApartmentState(ApartmentState.STA)
