@@ -942,6 +942,7 @@ Partial Friend Class ButtonOfAccountHandlingEvent
             Dim i As Integer = MyApp.ActiveCell.Row
             If i <= AcctSt Or i > AcctSt + AcctCur - 1 Then
                 MessageOut("修正対象の行にあるセルをクリックしてください。", MessageBoxButtons.OK, "Confirm", MessageBoxIcon.Exclamation)
+                wshtAcct.Dispose()
                 Exit Sub
             End If
 
@@ -1132,6 +1133,7 @@ Partial Friend Class ButtonOfAccountHandlingEvent
                                     rngSrc.Dispose()
                                     rngDst.Dispose()
                                 End If
+                                .Range(.Cells(i, 1), .Cells(i, 20)).Interior.ColorIndex = XlColorIndex.xlColorIndexNone
                                 i = i + 1
                                 ' Template row 4 is copied into the row freed below the struck
                                 ' one. The modified data is then written there by SetAcctSheet.
@@ -1208,6 +1210,7 @@ Partial Friend Class ButtonOfAccountHandlingEvent
             Dim i As Integer = MyApp.ActiveCell.Row
             If i <= AcctSt Or i > AcctSt + AcctCur - 1 Then
                 MessageOut("No. 2 以降の有効な行にあるセルをクリックしてください。", MessageBoxButtons.OK, "Confirm", MessageBoxIcon.Exclamation)
+                wshtAcct.Dispose()
                 Exit Sub
             End If
 

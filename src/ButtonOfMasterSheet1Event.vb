@@ -442,6 +442,7 @@ Partial Friend Class ButtonOfMasterSheet1Event
         ' The carried-forward total is read from the account sheet before wshtCheck is pointed
         ' at the new master sheet.
         totalCarriedForward = CType(wshtCheck.Cells(AcctSt, 14).Value, Long)
+        wshtCheck.Dispose()
 
         totalRevenue = 0
         totalExpenditure = 0
@@ -1006,6 +1007,7 @@ ProcOut:
                 .Visible = XlSheetVisibility.xlSheetVeryHidden
             End With
 
+            wshtTmp.Dispose()
             wshtTmp = Nothing
             wshtCnvMaster = Nothing
 

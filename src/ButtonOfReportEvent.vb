@@ -215,6 +215,8 @@ Partial Friend Class ButtonOfReportEvent
             CType(MyApp, Excel._Application).DisplayAlerts = True
         Catch ex As Exception
             IrcMakeBook = -1
+            If Not newBook Is Nothing Then CType(newBook, Excel._Workbook).Close(False)
+            CType(MyApp, Excel._Application).DisplayAlerts = True
         End Try
         If bRet = True Then
             Call EndSpeedup()
@@ -435,6 +437,8 @@ Partial Friend Class ButtonOfReportEvent
             CType(MyApp, Excel._Application).DisplayAlerts = True
         Catch ex As Exception
             IrcMakeBook = -1
+            If Not newBook Is Nothing Then CType(newBook, Excel._Workbook).Close(False)
+            CType(MyApp, Excel._Application).DisplayAlerts = True
         End Try
         If bRet = True Then
             Call EndSpeedup()
@@ -620,6 +624,8 @@ Partial Friend Class ButtonOfReportEvent
             CType(MyApp, Excel._Application).DisplayAlerts = True
         Catch ex As Exception
             IrcMakeBook = -1
+            If Not newBook Is Nothing Then CType(newBook, Excel._Workbook).Close(False)
+            CType(MyApp, Excel._Application).DisplayAlerts = True
         End Try
         If bRet = True Then
             Call EndSpeedup()
@@ -920,6 +926,8 @@ Partial Friend Class ButtonOfReportEvent
             End If
         Catch ex As Exception
             IrcMakeBook = -1
+            If Not newBook Is Nothing Then CType(newBook, Excel._Workbook).Close(False)
+            CType(MyApp, Excel._Application).DisplayAlerts = True
         End Try
         If bRet = True Then Call EndSpeedup()
         If Not newSheet Is Nothing Then newSheet.Dispose()
@@ -1104,7 +1112,7 @@ Partial Friend Class ButtonOfReportEvent
                 If rowWrite > rowNo Then Exit For
             End If
         Next ir
-        sheetEach.Dispose()
+        If Not sheetEach Is Nothing Then sheetEach.Dispose()
         sheetMain.Dispose()
     End Sub
 

@@ -24,6 +24,7 @@ Friend Class ReportForm
         For indx As Integer = 5 To 16 Step 1
             ComboBox1.Items.Add(CStr(WshtRep.Cells(5, indx).Value))
         Next
+        WshtRep.Dispose()
         WshtRep = Nothing
         '会計年度内月数
         With CType(MyBook.Sheets(WshtAccount), Worksheet)

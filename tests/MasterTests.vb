@@ -128,14 +128,15 @@ Public Class MasterTests
         AddExpense("2026/05/11", "3000")
         Behind("ReplaceMaster_Click")
         Assert.Equal("変更確認", InstMenuNewM.Button1.Text)
-        SetCells(WshtNewMaster, "E20", "県助成金", "F20", 124)
+        ' 雑収入 goes too (予備費 1,000 less to balance): four current revenue lines, three new.
+        SetCells(WshtNewMaster, "E20", "県助成金", "F20", 124, "H17", "", "I17", "", "J19", "", "J23", 50000)
         Menu(InstMenuNewM, "Button1")
         Assert.Equal("マスター変更", InstMenuCnvM.Button1.Text)
         ' Neither the code nor the names match, so the user gives the 新No. of the renamed item.
         Assert.Equal(122.0, Cell(WshtReplaceMaster, "D17"))
         Assert.Null(Cell(WshtReplaceMaster, "E17"))
         Assert.Equal("県助成金", Cell(WshtReplaceMaster, "I17"))
-        SetCells(WshtReplaceMaster, "E17", 3)
+        SetCells(WshtReplaceMaster, "E17", 3, "E18", 1)
         Answer(Ok())
         Menu(InstMenuCnvM, "Button1")
         Assert.Empty(Unexpected)
@@ -149,6 +150,8 @@ Public Class MasterTests
         Assert.Equal(21.0, Cell(WshtAccount, "S12"))
         Assert.Equal(124.0, Cell(WshtMaster, "F20"))
         Assert.Equal("補助金県助成金", Cell(RepReportCover, "E11"))
+        ' The expense lines follow, read below the longer (current) revenue list.
+        Assert.Equal({"支出", "事務費", "予備費"}, {"E12", "E13", "E15"}.Select(Function(a) CStr(Cell(RepReportCover, a))))
         Assert.Equal("県助成金", Cell(RepAnnualRst, "B10"))
         ' The entry forms are rebuilt from the new master.
         Assert.Contains("県助成金", CType(Find(InstFormReveCode, "ComboBox6"), ComboBox).Items.Cast(Of Object).Select(Function(x) CStr(x)))
