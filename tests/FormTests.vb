@@ -4,15 +4,7 @@ Imports System.Reflection
 ''' While a cell of the sheet is being edited, the menu's buttons do nothing (CheckIfCellEdited).
 ''' </summary>
 Public Class CellEditTests
-    Implements IDisposable
-
-    Public Sub New()
-        StartProgram()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        StopProgram()
-    End Sub
+    Inherits ProgramTest
 
     Private Function Grid() As DataGridView
         Return System.Windows.Forms.Application.OpenForms("SheetWindow").Controls.OfType(Of DataGridView)().First()
@@ -46,15 +38,7 @@ End Class
 ''' A double-click zooms the dialogs 100 → 85 → 70 → 100 percent, fonts included.
 ''' </summary>
 Public Class ZoomTests
-    Implements IDisposable
-
-    Public Sub New()
-        StartProgram()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        StopProgram()
-    End Sub
+    Inherits ProgramTest
 
     <Fact>
     Public Sub DoubleClickCyclesTheZoomWithFonts()

@@ -3,15 +3,7 @@
 ''' the opening row holds 50,000 cash and 250,000 bank).
 ''' </summary>
 Public Class LedgerTests
-    Implements IDisposable
-
-    Public Sub New()
-        StartProgram()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        StopProgram()
-    End Sub
+    Inherits ProgramTest
 
     Private Function Ledger(address As String) As Object
         Return Cell(WshtAccount, address)

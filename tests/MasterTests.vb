@@ -8,17 +8,13 @@ Imports NetOffice.ExcelApi.Enums
 ''' 17-20, expenditure 事務費 21 / 事業費 22 / 予備費 23 in rows 21-23, 300,000 carried forward.
 ''' </summary>
 Public Class MasterTests
-    Implements IDisposable
+    Inherits ProgramTest
 
     Private ReadOnly Pink As Integer = RGB(255, 153, 204)
     Private ReadOnly Titles As New List(Of String)
 
-    Public Sub New()
-        StartProgram()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        StopProgram()
+    Public Overrides Sub Dispose()
+        MyBase.Dispose()
         ' The master menus of this run must not be shown or hidden by the next one.
         InstMenuNewM = Nothing
         InstMenuCnvM = Nothing

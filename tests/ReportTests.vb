@@ -3,15 +3,7 @@
 ''' opening row 50,000 cash and 250,000 bank), read back from 出力帳票 through the stand-in.
 ''' </summary>
 Public Class ReportTests
-    Implements IDisposable
-
-    Public Sub New()
-        StartProgram()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        StopProgram()
-    End Sub
+    Inherits ProgramTest
 
     Private ReadOnly Property OutDir As String
         Get

@@ -206,3 +206,16 @@ Friend Module TestHelper
     End Sub
 
 End Module
+
+''' Each test runs on its own start of the program, stopped when the test ends.
+Public MustInherit Class ProgramTest
+    Implements IDisposable
+
+    Public Sub New()
+        StartProgram()
+    End Sub
+
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
+        StopProgram()
+    End Sub
+End Class
