@@ -48,8 +48,8 @@ Partial Friend Class ButtonOfMasterSheet1Event
         Dim diColumn As Integer
         Dim i, j As Integer
 
-        wshtCurrentRep = CType(MyBook.Sheets(RepReportCover), Worksheet)
-        wshtCnvMaster = CType(MyBook.Sheets(WshtReplaceMaster), Worksheet)
+        wshtCurrentRep = MyBook.Sheets(RepReportCover)
+        wshtCnvMaster = MyBook.Sheets(WshtReplaceMaster)
 
         With wshtCnvMaster
             If iOpCode = 2 Then

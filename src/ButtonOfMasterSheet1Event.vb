@@ -188,7 +188,7 @@ Partial Friend Class ButtonOfMasterSheet1Event
                 , "Confirm", MsgBoxStyle.Exclamation)
         Else
 
-            wshtCnvMaster = CType(MyBook.Sheets(WshtReplaceMaster), Worksheet)
+            wshtCnvMaster = MyBook.Sheets(WshtReplaceMaster)
 
             wshtCnvMaster.Visible = XlSheetVisibility.xlSheetVisible
 
@@ -381,7 +381,7 @@ Partial Friend Class ButtonOfMasterSheet1Event
             ' finished.
             TempConvert = True
 
-            wshtReport = CType(MyBook.Sheets(SetRepMonthlyAct), Worksheet)
+            wshtReport = MyBook.Sheets(SetRepMonthlyAct)
 
             Call UnprotectSheet(SetRepMonthlyAct)
 
@@ -437,7 +437,7 @@ Partial Friend Class ButtonOfMasterSheet1Event
         Dim nErr As Integer
         Dim nix As Integer
 
-        wshtCheck = CType(MyBook.Sheets(WshtAccount), Worksheet)
+        wshtCheck = MyBook.Sheets(WshtAccount)
 
         ' The carried-forward total is read from the account sheet before wshtCheck is pointed
         ' at the new master sheet.
@@ -455,7 +455,7 @@ Partial Friend Class ButtonOfMasterSheet1Event
 
         Call UnprotectSheet(WshtNewMaster)
 
-        wshtCheck = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+        wshtCheck = MyBook.Sheets(WshtNewMaster)
 
         With wshtCheck
             ' B4 to B7 on the new master sheet hold the start rows of the sections.
@@ -600,7 +600,7 @@ Partial Friend Class ButtonOfMasterSheet1Event
         totalBudget = 0
         iRc = 0
 
-        wshtCheck = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+        wshtCheck = MyBook.Sheets(WshtNewMaster)
 
         With wshtCheck
 
@@ -750,12 +750,12 @@ ProcOut:
         Dim iBalanceSpecial As Integer
         Dim wserName As String
 
-        wshtCurrentRep = CType(MyBook.Sheets(RepReportCover), Worksheet)
+        wshtCurrentRep = MyBook.Sheets(RepReportCover)
         ' D2 on the cover report sheet gives the first row of the current special-account
         ' descriptions, which sit in column G.
         iCovStRowSpecial = CInt(wshtCurrentRep.Range("D2").Value)
 
-        wshtCnvMaster = CType(MyBook.Sheets(WshtReplaceMaster), Worksheet)
+        wshtCnvMaster = MyBook.Sheets(WshtReplaceMaster)
 
         With wshtCnvMaster
             iBalanceSpecial = 0
@@ -869,7 +869,7 @@ ProcOut:
         '-- 月別収支報告書設定シート作成 --
         Call UnprotectSheet(SetRepMonthlyRst)
 
-        wshtReportSetting = CType(MyBook.Sheets(SetRepMonthlyRst), Worksheet)
+        wshtReportSetting = MyBook.Sheets(SetRepMonthlyRst)
 
         Call DeleteAllShapes(wshtReportSetting, "All")
         wshtReportSetting.Cells.Clear()
@@ -880,7 +880,7 @@ ProcOut:
         '-- 中間決算報告書設定シート作成 --
         Call UnprotectSheet(SetRepInterimRst)
 
-        wshtInterimRestReport = CType(MyBook.Sheets(SetRepInterimRst), Worksheet)
+        wshtInterimRestReport = MyBook.Sheets(SetRepInterimRst)
 
         Call DeleteAllShapes(wshtInterimRestReport, "All")
         wshtInterimRestReport.Cells.Clear()
@@ -899,7 +899,7 @@ ProcOut:
         Call ProtectSheet(SetRepInterimRst)
 
         '-- 年度決算報告書設定シート作成 --
-        wshtAnnualRestReport = CType(MyBook.Sheets(SetRepAnnualRst), Worksheet)
+        wshtAnnualRestReport = MyBook.Sheets(SetRepAnnualRst)
 
         Call UnprotectSheet(SetRepAnnualRst)
 
@@ -997,7 +997,7 @@ ProcOut:
 
             Call UnprotectSheet(WshtNewMaster)
 
-            wshtTmp = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+            wshtTmp = MyBook.Sheets(WshtNewMaster)
             wshtCnvMaster = wshtTmp
 
             With wshtTmp
@@ -1015,7 +1015,7 @@ ProcOut:
 
             'マスター登録メニューセット
 
-            wshtTmp = CType(MyBook.Sheets(WshtAccount), Worksheet)
+            wshtTmp = MyBook.Sheets(WshtAccount)
             ' The account sheet is activated before the menu is refreshed.
             wshtTmp.Activate()
             wshtTmp.Dispose()
@@ -1058,8 +1058,8 @@ ProcOut:
 
             Call UnprotectSheet(WshtNewMaster)
 
-            wshtCnvMaster = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
-            wshtMasterSheet = CType(MyBook.Sheets(WshtMaster), Worksheet)
+            wshtCnvMaster = MyBook.Sheets(WshtNewMaster)
+            wshtMasterSheet = MyBook.Sheets(WshtMaster)
 
             With wshtCnvMaster
                 ' B9 holds the last column of the last account block, B4 + 1 the first row of
@@ -1198,7 +1198,7 @@ ProcOut:
 
             Call UnprotectSheet(WshtNewMaster)
 
-            wshtCnvMaster = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+            wshtCnvMaster = MyBook.Sheets(WshtNewMaster)
 
             With wshtCnvMaster
                 iColumnAddNo = CInt(.Range("B9").Value)

@@ -60,7 +60,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
         '高速化
         StartSpeedup()
         '年度更新処理（年度,決算,残高,伝票設定）
-        Dim e As Worksheet = CType(MyBook.Sheets(WshtAccount), Worksheet)
+        Dim e As Worksheet = MyBook.Sheets(WshtAccount)
         UnprotectSheet(WshtAccount)
         Dim curYear, fisYear As Integer
         Dim nRows As Integer
@@ -116,9 +116,9 @@ Partial Friend Class ButtonOfMasterSheet2Event
         UnprotectSheet(WshtReplaceMaster)
         ' MakeReportCover above reads its lists from this sheet through GetDescription, so it
         ' must run before the sheet is cleared here.
-        e = CType(MyBook.Sheets(WshtReplaceMaster), Worksheet)
+        e = MyBook.Sheets(WshtReplaceMaster)
         With e
-            With CType(.Cells, Range)
+            With .Cells
                 .Clear()
             End With
             DeleteAllShapes(e, "All")
@@ -127,7 +127,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
         End With
         ProtectSheet(WshtReplaceMaster)
         'マスター読込
-        e = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+        e = MyBook.Sheets(WshtNewMaster)
         e.Activate()
         'メニュー閉じ
         InstMenuNewM.Close() : NewMButtonEventCollection = Nothing
@@ -144,7 +144,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
         '年度報告書設定関連非表示
         HideReportSettingSheets()
         'シート調整
-        e = CType(MyBook.Sheets(WshtAccount), Worksheet)
+        e = MyBook.Sheets(WshtAccount)
         e.Activate()
         'メニュー表示
         ShowOrHideMenuForm()
@@ -195,7 +195,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
         GetDescription(iOpCode, nameArray1, nArray1, nameArray2, nArray2, nameArray3, nArray3)
         'Xlsx更新年度報告表紙
         UnprotectSheet(RepReportCover)
-        Dim e As Worksheet = CType(MyBook.Sheets(RepReportCover), Worksheet)
+        Dim e As Worksheet = MyBook.Sheets(RepReportCover)
         With e
             Dim curRows As Integer
             Dim upNum As String
@@ -204,20 +204,20 @@ Partial Friend Class ButtonOfMasterSheet2Event
             Dim idx As Integer
             Dim strTemp As String
             strTemp = FYearStDate.ToString("yyyy")
-            CType(.Cells(1, 1), Range).Value = strTemp & "年度　会計報告書"
+            .Cells(1, 1).Value = strTemp & "年度　会計報告書"
             ' List 1 fills columns 6 and 7 from row D2 downward with fields 1 and 2 of each
             ' entry.
-            curRows = CType(.Cells(2, 4), Range).Value
+            curRows = .Cells(2, 4).Value
             For i = 1 To nArray1
-                CType(.Cells(curRows + i - 1, 6), Range).Value = nameArray1(1, i - 1)
-                CType(.Cells(curRows + i - 1, 7), Range).Value = nameArray1(2, i - 1)
+                .Cells(curRows + i - 1, 6).Value = nameArray1(1, i - 1)
+                .Cells(curRows + i - 1, 7).Value = nameArray1(2, i - 1)
             Next i
             ' D5 still holds the advance-payment row written by the previous run, so A8:E down
             ' to that row is the old body. A blank D5, or one below 8, clears row 8 only.
             ' Example: D5 at 40 clears A8:E40.
             curRows = 0
-            If CheckIfBlank(CType(.Cells(5, 4), Range).Value) = False Then
-                curRows = CType(.Cells(5, 4), Range).Value
+            If CheckIfBlank(.Cells(5, 4).Value) = False Then
+                curRows = .Cells(5, 4).Value
             End If
             If curRows < 8 Then
                 curRows = 8
@@ -226,7 +226,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             upNum = "2-"
             Dim n As Integer = 0
             Dim dt As Integer = 0
-            curRows = CType(.Cells(3, 4), Range).Value
+            curRows = .Cells(3, 4).Value
             sDesc = ""
             sCode = ""
             ' Entries are grouped by field 0, and only consecutive equal values form one
@@ -245,7 +245,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
                     ' The group number is turned into text by implicit conversion.
                     strTemp = n
                     sCode = upNum & strTemp
-                    With CType(.Cells(curRows, 1), Range)
+                    With .Cells(curRows, 1)
                         .Value = sCode & " " & sDesc
                         .Font.Size = 12
                         .IndentLevel = 1
@@ -253,21 +253,21 @@ Partial Friend Class ButtonOfMasterSheet2Event
                         .Borders.LineStyle = XlLineStyle.xlContinuous
                         .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
                     End With
-                    With CType(.Cells(curRows, 2), Range)
+                    With .Cells(curRows, 2)
                         .Font.Size = 12
                         .ShrinkToFit = True
                         .Borders.LineStyle = XlLineStyle.xlContinuous
                         .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
                     End With
                     If sHead = "" Then
-                        CType(.Cells(curRows, 2), Range).Value = nameArray2(2, idx - 1)
-                        CType(.Cells(curRows, 4), Range).Value = ""
-                        CType(.Cells(curRows, 5), Range).Value = sDesc
-                        With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                        .Cells(curRows, 2).Value = nameArray2(2, idx - 1)
+                        .Cells(curRows, 4).Value = ""
+                        .Cells(curRows, 5).Value = sDesc
+                        With .Range(.Cells(curRows, 4), .Cells(curRows, 5))
                             .Borders.LineStyle = XlLineStyle.xlContinuous
                         End With
                     Else
-                        CType(.Cells(curRows, 2), Range).Value = "左記項目の合計金額"
+                        .Cells(curRows, 2).Value = "左記項目の合計金額"
                         'nameArray2(0,0..idx-1) perfect match count
                         Dim nMatch As Integer = 1
                         ' nMatch counts this entry plus the following consecutive ones with
@@ -282,16 +282,16 @@ Partial Friend Class ButtonOfMasterSheet2Event
                                 nMatch = nMatch + 1
                             Next j
                         End If
-                        CType(.Cells(curRows, 4), Range).Value = curRows + nMatch
-                        CType(.Cells(curRows, 5), Range).Value = sDesc & "（全額）"
-                        With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                        .Cells(curRows, 4).Value = curRows + nMatch
+                        .Cells(curRows, 5).Value = sDesc & "（全額）"
+                        With .Range(.Cells(curRows, 4), .Cells(curRows, 5))
                             .Borders.LineStyle = XlLineStyle.xlContinuous
                         End With
                         curRows = curRows + 1
                         dt = dt + 1
                         strTemp = dt
                         strTemp = sCode & "-" & strTemp
-                        With CType(.Cells(curRows, 1), Range)
+                        With .Cells(curRows, 1)
                             .Value = strTemp & " " & sHead
                             .Font.Size = 12
                             .IndentLevel = 2
@@ -299,16 +299,16 @@ Partial Friend Class ButtonOfMasterSheet2Event
                             .Borders.LineStyle = XlLineStyle.xlContinuous
                             .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
                         End With
-                        With CType(.Cells(curRows, 2), Range)
+                        With .Cells(curRows, 2)
                             .Value = nameArray2(2, idx - 1)
                             .Font.Size = 12
                             .ShrinkToFit = True
                             .Borders.LineStyle = XlLineStyle.xlContinuous
                             .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
                         End With
-                        CType(.Cells(curRows, 4), Range).Value = ""
-                        CType(.Cells(curRows, 5), Range).Value = sDesc & sHead
-                        With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                        .Cells(curRows, 4).Value = ""
+                        .Cells(curRows, 5).Value = sDesc & sHead
+                        With .Range(.Cells(curRows, 4), .Cells(curRows, 5))
                             .Borders.LineStyle = XlLineStyle.xlContinuous
                         End With
                     End If
@@ -318,7 +318,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
                     dt = dt + 1
                     strTemp = dt
                     strTemp = sCode & "-" & strTemp
-                    With CType(.Cells(curRows, 1), Range)
+                    With .Cells(curRows, 1)
                         .Value = strTemp & " " & sHead
                         .Font.Size = 12
                         .IndentLevel = 2
@@ -326,16 +326,16 @@ Partial Friend Class ButtonOfMasterSheet2Event
                         .Borders.LineStyle = XlLineStyle.xlContinuous
                         .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
                     End With
-                    With CType(.Cells(curRows, 2), Range)
+                    With .Cells(curRows, 2)
                         .Value = nameArray2(2, idx - 1)
                         .Font.Size = 12
                         .ShrinkToFit = True
                         .Borders.LineStyle = XlLineStyle.xlContinuous
                         .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
                     End With
-                    CType(.Cells(curRows, 4), Range).Value = ""
-                    CType(.Cells(curRows, 5), Range).Value = sDesc & sHead
-                    With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                    .Cells(curRows, 4).Value = ""
+                    .Cells(curRows, 5).Value = sDesc & sHead
+                    With .Range(.Cells(curRows, 4), .Cells(curRows, 5))
                         .Borders.LineStyle = XlLineStyle.xlContinuous
                     End With
                 End If
@@ -345,7 +345,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             n = 0
             dt = 0
             curRows = curRows + 1
-            With CType(.Cells(curRows, 1), Range)
+            With .Cells(curRows, 1)
                 .Value = "3 支出"
                 .Font.Size = 14
                 .Font.Bold = True
@@ -354,7 +354,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
                 .Borders(XlBordersIndex.xlEdgeTop).Weight = XlBorderWeight.xlMedium
                 .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
             End With
-            With CType(.Cells(curRows, 2), Range)
+            With .Cells(curRows, 2)
                 .Value = "全支出金額"
                 .Font.Size = 12
                 .ShrinkToFit = True
@@ -362,13 +362,13 @@ Partial Friend Class ButtonOfMasterSheet2Event
                 .Borders(XlBordersIndex.xlEdgeTop).Weight = XlBorderWeight.xlMedium
                 .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
             End With
-            CType(.Cells(curRows, 4), Range).Value = ""
-            CType(.Cells(curRows, 5), Range).Value = "支出"
-            With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+            .Cells(curRows, 4).Value = ""
+            .Cells(curRows, 5).Value = "支出"
+            With .Range(.Cells(curRows, 4), .Cells(curRows, 5))
                 .Borders.LineStyle = XlLineStyle.xlContinuous
             End With
             ' D4 records the expense header row.
-            CType(.Cells(4, 4), Range).Value = curRows   '支出はRows(4)
+            .Cells(4, 4).Value = curRows   '支出はRows(4)
             sDesc = ""
             For idx = 1 To nArray3
                 sHead = nameArray3(1, idx - 1)
@@ -380,7 +380,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
                     n = n + 1
                     strTemp = n
                     sCode = upNum & strTemp
-                    With CType(.Cells(curRows, 1), Range)
+                    With .Cells(curRows, 1)
                         .Value = sCode & " " & sDesc
                         .Font.Size = 12
                         .IndentLevel = 1
@@ -388,21 +388,21 @@ Partial Friend Class ButtonOfMasterSheet2Event
                         .Borders.LineStyle = XlLineStyle.xlContinuous
                         .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
                     End With
-                    With CType(.Cells(curRows, 2), Range)
+                    With .Cells(curRows, 2)
                         .Font.Size = 12
                         .ShrinkToFit = True
                         .Borders.LineStyle = XlLineStyle.xlContinuous
                         .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
                     End With
                     If sHead = "" Then
-                        CType(.Cells(curRows, 2), Range).Value = nameArray3(2, idx - 1)
-                        CType(.Cells(curRows, 4), Range).Value = ""
-                        CType(.Cells(curRows, 5), Range).Value = sDesc
-                        With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                        .Cells(curRows, 2).Value = nameArray3(2, idx - 1)
+                        .Cells(curRows, 4).Value = ""
+                        .Cells(curRows, 5).Value = sDesc
+                        With .Range(.Cells(curRows, 4), .Cells(curRows, 5))
                             .Borders.LineStyle = XlLineStyle.xlContinuous
                         End With
                     Else
-                        CType(.Cells(curRows, 2), Range).Value = "左記項目の合計金額"
+                        .Cells(curRows, 2).Value = "左記項目の合計金額"
                         Dim nMatch As Integer = 1
                         If idx < nArray3 Then
                             For j = idx + 1 To nArray3
@@ -412,16 +412,16 @@ Partial Friend Class ButtonOfMasterSheet2Event
                                 nMatch = nMatch + 1
                             Next j
                         End If
-                        CType(.Cells(curRows, 4), Range).Value = curRows + nMatch
-                        CType(.Cells(curRows, 5), Range).Value = sDesc & "（全額）"
-                        With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                        .Cells(curRows, 4).Value = curRows + nMatch
+                        .Cells(curRows, 5).Value = sDesc & "（全額）"
+                        With .Range(.Cells(curRows, 4), .Cells(curRows, 5))
                             .Borders.LineStyle = XlLineStyle.xlContinuous
                         End With
                         curRows = curRows + 1
                         dt = dt + 1
                         strTemp = dt
                         strTemp = sCode & "-" & strTemp
-                        With CType(.Cells(curRows, 1), Range)
+                        With .Cells(curRows, 1)
                             .Value = strTemp & " " & sHead
                             .Font.Size = 12
                             .IndentLevel = 2
@@ -429,16 +429,16 @@ Partial Friend Class ButtonOfMasterSheet2Event
                             .Borders.LineStyle = XlLineStyle.xlContinuous
                             .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
                         End With
-                        With CType(.Cells(curRows, 2), Range)
+                        With .Cells(curRows, 2)
                             .Value = nameArray3(2, idx - 1)
                             .Font.Size = 12
                             .ShrinkToFit = True
                             .Borders.LineStyle = XlLineStyle.xlContinuous
                             .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
                         End With
-                        CType(.Cells(curRows, 4), Range).Value = ""
-                        CType(.Cells(curRows, 5), Range).Value = sDesc & sHead
-                        With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                        .Cells(curRows, 4).Value = ""
+                        .Cells(curRows, 5).Value = sDesc & sHead
+                        With .Range(.Cells(curRows, 4), .Cells(curRows, 5))
                             .Borders.LineStyle = XlLineStyle.xlContinuous
                         End With
                     End If
@@ -447,7 +447,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
                     dt = dt + 1
                     strTemp = dt
                     strTemp = sCode & "-" & strTemp
-                    With CType(.Cells(curRows, 1), Range)
+                    With .Cells(curRows, 1)
                         .Value = strTemp & " " & sHead
                         .Font.Size = 12
                         .IndentLevel = 2
@@ -455,23 +455,23 @@ Partial Friend Class ButtonOfMasterSheet2Event
                         .Borders.LineStyle = XlLineStyle.xlContinuous
                         .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
                     End With
-                    With CType(.Cells(curRows, 2), Range)
+                    With .Cells(curRows, 2)
                         .Value = nameArray3(2, idx - 1)
                         .Font.Size = 12
                         .ShrinkToFit = True
                         .Borders.LineStyle = XlLineStyle.xlContinuous
                         .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
                     End With
-                    CType(.Cells(curRows, 4), Range).Value = ""
-                    CType(.Cells(curRows, 5), Range).Value = sDesc & sHead
-                    With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+                    .Cells(curRows, 4).Value = ""
+                    .Cells(curRows, 5).Value = sDesc & sHead
+                    With .Range(.Cells(curRows, 4), .Cells(curRows, 5))
                         .Borders.LineStyle = XlLineStyle.xlContinuous
                     End With
                 End If
             Next idx
             curRows = curRows + 1
             '仮払いの収支
-            With CType(.Cells(curRows, 1), Range)
+            With .Cells(curRows, 1)
                 .Value = "4 仮払い"
                 .Font.Size = 14
                 .Font.Bold = True
@@ -481,7 +481,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
                 .Borders(XlBordersIndex.xlEdgeBottom).Weight = XlBorderWeight.xlMedium
                 .Borders(XlBordersIndex.xlEdgeLeft).Weight = XlBorderWeight.xlMedium
             End With
-            With CType(.Cells(curRows, 2), Range)
+            With .Cells(curRows, 2)
                 .Value = "仮払いの収支［決算時には収支合計がゼロ（仕掛かりナシ）となるよう管理する］"
                 .Font.Size = 12
                 .ShrinkToFit = True
@@ -491,13 +491,13 @@ Partial Friend Class ButtonOfMasterSheet2Event
                 .Borders(XlBordersIndex.xlEdgeRight).Weight = XlBorderWeight.xlMedium
             End With
             ' The next run's clear reaches down to the row stored here.
-            CType(.Cells(5, 4), Range).Value = curRows   '仮払いの収支はRows(5)
-            CType(.Cells(curRows, 5), Range).Value = "仮払いの収支"
-            With .Range(CType(.Cells(curRows, 4), Range), CType(.Cells(curRows, 5), Range))
+            .Cells(5, 4).Value = curRows   '仮払いの収支はRows(5)
+            .Cells(curRows, 5).Value = "仮払いの収支"
+            With .Range(.Cells(curRows, 4), .Cells(curRows, 5))
                 .Borders.LineStyle = XlLineStyle.xlContinuous
             End With
             '数値書式設定
-            With .Range(CType(.Cells(3, 1), Range), CType(.Cells(curRows, 2), Range))
+            With .Range(.Cells(3, 1), .Cells(curRows, 2))
                 ' NumberFormatLocal takes the format in the locale's own syntax. It applies to
                 ' columns A and B from row 3 down to the last row.
                 .NumberFormatLocal = "_ * #,##0_ ;_ * -#,##0_ ;_ * ""-""_ ;_ @_ "
@@ -522,36 +522,36 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Else
             iCol = 7 : iColDesc = 8
         End If
-        Dim e As Worksheet = CType(MyBook.Sheets(WshtReplaceMaster), Worksheet)
+        Dim e As Worksheet = MyBook.Sheets(WshtReplaceMaster)
         With e
             'nameArray1
             Dim nicv, curRow1 As Integer
             curRow1 = 6
-            nArray1 = CType(.Cells(curRow1, iCol), Range).Value
+            nArray1 = .Cells(curRow1, iCol).Value
             ' A count of 0 gives an empty second dimension, and the loop below does not run.
             ReDim nameArray1(2, nArray1 - 1)
             For nicv = 1 To nArray1
-                nameArray1(0, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc), Range).Value
-                nameArray1(1, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc + 1), Range).Value
-                nameArray1(2, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc + 3), Range).Value
+                nameArray1(0, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc).Value
+                nameArray1(1, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc + 1).Value
+                nameArray1(2, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc + 3).Value
             Next nicv
             'nameArray2
             curRow1 = curRow1 + Math.Max(nArray1, CInt(.Cells(curRow1, 5).Value)) + 2
-            nArray2 = CType(.Cells(curRow1, iCol), Range).Value
+            nArray2 = .Cells(curRow1, iCol).Value
             ReDim nameArray2(2, nArray2 - 1)
             For nicv = 1 To nArray2
-                nameArray2(0, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc), Range).Value
-                nameArray2(1, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc + 1), Range).Value
-                nameArray2(2, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc + 3), Range).Value
+                nameArray2(0, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc).Value
+                nameArray2(1, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc + 1).Value
+                nameArray2(2, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc + 3).Value
             Next nicv
             'nameArray3
             curRow1 = curRow1 + Math.Max(nArray2, CInt(.Cells(curRow1, 5).Value)) + 2
-            nArray3 = CType(.Cells(curRow1, iCol), Range).Value
+            nArray3 = .Cells(curRow1, iCol).Value
             ReDim nameArray3(2, nArray3 - 1)
             For nicv = 1 To nArray3
-                nameArray3(0, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc), Range).Value
-                nameArray3(1, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc + 1), Range).Value
-                nameArray3(2, nicv - 1) = CType(.Cells(curRow1 + 1 + nicv, iColDesc + 3), Range).Value
+                nameArray3(0, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc).Value
+                nameArray3(1, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc + 1).Value
+                nameArray3(2, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc + 3).Value
             Next nicv
         End With
         e.Dispose()
@@ -564,21 +564,21 @@ Partial Friend Class ButtonOfMasterSheet2Event
         '暫定マスターをコピー(マスター更新)
         UnprotectSheet(WshtNewMaster)
         TrimMaster()
-        Dim e As Worksheet = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+        Dim e As Worksheet = MyBook.Sheets(WshtNewMaster)
         DeleteAllShapes(e, "All")
         CopyCellsAll(WshtNewMaster, WshtMaster)
-        e = CType(MyBook.Sheets(WshtMaster), Worksheet)
+        e = MyBook.Sheets(WshtMaster)
         With e
             ' Formulas become constants, so the master no longer recalculates from anything
             ' cleared afterwards.
-            With CType(.UsedRange, Range)
+            With .UsedRange
                 .Value = .Value
             End With
         End With
         ProtectSheet(WshtMaster)
-        e = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+        e = MyBook.Sheets(WshtNewMaster)
         With e
-            With CType(.Cells, Range)
+            With .Cells
                 ' Every cell is locked before the sheet is protected again.
                 .Clear() : .Locked = True
             End With
@@ -613,7 +613,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
     ''' </summary>
     Private Sub TrimMaster()
         '幅の狭い方の大きさにカットする
-        Dim e As Worksheet = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+        Dim e As Worksheet = MyBook.Sheets(WshtNewMaster)
         Dim nCol, nLastCol, nn1, nn2, nnX, nnY As Integer
         Dim strTemp, strTemp2, str1, rep1, rep2, strFrom, strTo, colName As String
         Dim r, nRow, nRowNext, nRowC, idx As Integer
@@ -724,10 +724,10 @@ Partial Friend Class ButtonOfMasterSheet2Event
     ''' </summary>
     Private Sub MakeAnnualReport()
         Dim cumlFreward As Long
-        Dim e As Worksheet = CType(MyBook.Sheets(WshtAccount), Worksheet)
+        Dim e As Worksheet = MyBook.Sheets(WshtAccount)
         With e
             '繰越金額
-            cumlFreward = CLng(CType(.Cells(AcctSt, 14), Range).Value)
+            cumlFreward = CLng(.Cells(AcctSt, 14).Value)
         End With
         e.Dispose()
         '年度報告書作成
@@ -746,19 +746,19 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Dim iRow, iCol As Integer
         Dim strTemp, strTemp2 As String
         CopyCellsAll(SetRepMonthlyAct, RepMonthlyAct)
-        Dim e As Worksheet = CType(MyBook.Sheets(RepMonthlyAct), Worksheet)
+        Dim e As Worksheet = MyBook.Sheets(RepMonthlyAct)
         With e
-            CType(.Cells, Range).Font.Name = FontName
-            CType(.Range("E3"), Range).Value = FYearStDate
+            .Cells.Font.Name = FontName
+            .Range("E3").Value = FYearStDate
             '配分繰越額
-            With CType(.Range("E5:P5"), Range)
+            With .Range("E5:P5")
                 .FormulaHidden = False
                 .Value = .Value
                 .FormulaHidden = True
             End With
-            CType(.Range("F3:P3"), Range).ClearContents()
+            .Range("F3:P3").ClearContents()
             '月別集計
-            With CType(.Range("E12:P12"), Range)
+            With .Range("E12:P12")
                 .FormulaHidden = False
                 .Value = .Value
                 .FormulaHidden = True
@@ -768,14 +768,14 @@ Partial Friend Class ButtonOfMasterSheet2Event
             MakeSheetFromTemplate(RepMonthlyAct, 16, endRow)
             ' The carry-forward total goes into column C of the first result row, and its
             ' column D mirrors it.
-            CType(.Cells(RstOrg + 1, 3), Range).Value = totalCarriedForward
+            .Cells(RstOrg + 1, 3).Value = totalCarriedForward
             For iRow = RstOrg + 1 To RedAft
                 strTemp = CStr(iRow)
                 If iRow = RstOrg + 1 Then
                     'D20
-                    CType(.Cells(iRow, 4), Range).Formula = "=C" & strTemp
+                    .Cells(iRow, 4).Formula = "=C" & strTemp
                 Else
-                    cRange = CType(.Cells(iRow, 3), Range)
+                    cRange = .Cells(iRow, 3)
                     If cRange.HasFormula Then
                         account3Cell = cRange.Formula
                         ' Column C's formula is copied to D through P by replacing every
@@ -785,38 +785,38 @@ Partial Friend Class ButtonOfMasterSheet2Event
                         ' template formulas may use C only as a column letter.
                         For iCol = 4 To 16
                             strTemp2 = IntToAlphabet(iCol)
-                            CType(.Cells(iRow, iCol), Range).Formula = Replace(account3Cell, "C", strTemp2, 1, -1, CompareMethod.Binary)
+                            .Cells(iRow, iCol).Formula = Replace(account3Cell, "C", strTemp2, 1, -1, CompareMethod.Binary)
                         Next iCol
                     Else
                         ' A row without a formula in column C is an input row: column D totals
                         ' E to P, and the monthly cells start empty.
                         account3Cell = "=SUM(E" & strTemp & ":P" & strTemp & ")"
-                        CType(.Cells(iRow, 4), Range).Formula = account3Cell
-                        CType(.Range(CType(.Cells(iRow, 5), Range), CType(.Cells(iRow, 16), Range)), Range).Value = ""
+                        .Cells(iRow, 4).Formula = account3Cell
+                        .Range(.Cells(iRow, 5), .Cells(iRow, 16)).Value = ""
                     End If
                 End If
             Next iRow
             For iRow = EstAft + 1 To EedAft
                 strTemp = CStr(iRow)
-                cRange = CType(.Cells(iRow, 3), Range)
+                cRange = .Cells(iRow, 3)
                 If cRange.HasFormula Then
                     account3Cell = cRange.Formula
                     For iCol = 4 To 16
                         strTemp2 = IntToAlphabet(iCol)
-                        CType(.Cells(iRow, iCol), Range).Formula = Replace(account3Cell, "C", strTemp2, 1, -1, CompareMethod.Binary)
+                        .Cells(iRow, iCol).Formula = Replace(account3Cell, "C", strTemp2, 1, -1, CompareMethod.Binary)
                     Next iCol
                 Else
                     account3Cell = "=SUM(E" & strTemp & ":P" & strTemp & ")"
-                    CType(.Cells(iRow, 4), Range).Formula = account3Cell
-                    CType(.Range(CType(.Cells(iRow, 5), Range), CType(.Cells(iRow, 16), Range)), Range).Value = ""
+                    .Cells(iRow, 4).Formula = account3Cell
+                    .Range(.Cells(iRow, 5), .Cells(iRow, 16)).Value = ""
                 End If
             Next iRow
             ' The DifAft row always takes the column C formula, without checking for a plain
             ' value.
-            account0Cell = CType(.Cells(DifAft, 3), Range).Formula
+            account0Cell = .Cells(DifAft, 3).Formula
             For iCol = 4 To 16
                 strTemp2 = IntToAlphabet(iCol)
-                CType(.Cells(DifAft, iCol), Range).Formula = Replace(account0Cell, "C", strTemp2, 1, -1, CompareMethod.Binary)
+                .Cells(DifAft, iCol).Formula = Replace(account0Cell, "C", strTemp2, 1, -1, CompareMethod.Binary)
             Next iCol
         End With
         ProtectSheet(RepMonthlyAct)
@@ -836,59 +836,59 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Dim tranCumul As String = "=INDEX(" & RepMonthlyAct & "!$A$+:$P$+,,$E$3)"
         Dim tranCumF As String = "=SUM(INDEX(" & RepMonthlyAct & "!$A$+:$P$+,,5):" & "INDEX(" & RepMonthlyAct & "!$A$+:$P$+,,$E$3))"
         Dim avlfund As String
-        Dim e As Worksheet = CType(MyBook.Sheets(RepMonthlyAct), Worksheet)
+        Dim e As Worksheet = MyBook.Sheets(RepMonthlyAct)
         ' Read before e is pointed at RepMonthlyRst. This value becomes the default choice in
         ' D5.
         avlfund = CStr(e.Range("E5").Value)
 
         '年度決算　月次結果
         UnprotectSheet(RepMonthlyRst)
-        e = CType(MyBook.Sheets(RepMonthlyRst), Worksheet)
+        e = MyBook.Sheets(RepMonthlyRst)
         DeleteAllShapes(e, "All")
         ProtectSheet(RepMonthlyRst)
         CopyCellsAll(SetRepMonthlyRst, RepMonthlyRst)
         Dim curFUND, curMONTH, rFundCode, rMonthCode, field As String
         Dim iRow, iCol, nCount As Integer
         With e
-            CType(.Cells, Range).Font.Name = FontName
+            .Cells.Font.Name = FontName
             ' Inside each found formula, the text of N2 followed by an ampersand and a quote
             ' is replaced by a quote followed by the text of O2.
-            rFundCode = CType(.Range("N2"), Range).Value
-            rMonthCode = CType(.Range("O2"), Range).Value
+            rFundCode = .Range("N2").Value
+            rMonthCode = .Range("O2").Value
             curFUND = rFundCode & "&"""
             curMONTH = """" & rMonthCode
-            nCount = CType(.Range("P2"), Range).Value
-            field = CType(.Range("Q2"), Range).Value
+            nCount = .Range("P2").Value
+            field = .Range("Q2").Value
             Dim curFound As String = ""
             ' Searches Q3 down to row P2 + 2 for the first cell whose value equals Q2 and
             ' takes its formula. With no match, curFound stays empty and E1 is emptied. The
             ' column S search with R2 and S2 works the same way for F1.
             For iRow = 1 To nCount
                 iCol = iRow + 2
-                If field = CStr(CType(.Range("Q" & CStr(iCol)), Range).Value) Then
-                    curFound = CType(.Range("Q" & CStr(iCol)), Range).Formula
+                If field = CStr(.Range("Q" & CStr(iCol)).Value) Then
+                    curFound = .Range("Q" & CStr(iCol)).Formula
                     curFound = Replace(curFound, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
                     curFound = Replace(curFound, curFUND, curMONTH, 1, -1, CompareMethod.Binary)
                     Exit For
                 End If
             Next iRow
-            nCount = CType(.Range("R2"), Range).Value
-            field = CType(.Range("S2"), Range).Value
+            nCount = .Range("R2").Value
+            field = .Range("S2").Value
             Dim durFound As String = ""
             For iRow = 1 To nCount
                 iCol = iRow + 2
-                If field = CStr(CType(.Range("S" & CStr(iCol)), Range).Value) Then
-                    durFound = CType(.Range("S" & CStr(iCol)), Range).Formula
+                If field = CStr(.Range("S" & CStr(iCol)).Value) Then
+                    durFound = .Range("S" & CStr(iCol)).Formula
                     durFound = Replace(durFound, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
                     durFound = Replace(durFound, curFUND, curMONTH, 1, -1, CompareMethod.Binary)
                     Exit For
                 End If
             Next iRow
-            CType(.Range("E1"), Range).Formula = curFound
-            CType(.Range("F1"), Range).Formula = durFound
-            CType(.Range("E3"), Range).Formula = Replace(CStr(CType(.Range("E3"), Range).Formula), SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
-            CType(.Range("E5"), Range).Formula = Replace(CStr(CType(.Range("E5"), Range).Formula), SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
-            With CType(.Range("D5"), Range)
+            .Range("E1").Formula = curFound
+            .Range("F1").Formula = durFound
+            .Range("E3").Formula = Replace(CStr(.Range("E3").Formula), SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
+            .Range("E5").Formula = Replace(CStr(.Range("E5").Formula), SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
+            With .Range("D5")
                 With .Validation
                     .Delete()
                     .Add(XlDVType.xlValidateList, XlDVAlertStyle.xlValidAlertWarning, XlFormatConditionOperator.xlBetween, fundCF)
@@ -900,41 +900,41 @@ Partial Friend Class ButtonOfMasterSheet2Event
             Dim endRow As Integer
             Dim strTemp As String
             MakeSheetFromTemplate(RepMonthlyRst, 6, endRow)
-            CType(.Cells(RstOrg + 1, 3), Range).Value = totalCarriedForward
+            .Cells(RstOrg + 1, 3).Value = totalCarriedForward
             For iRow = RstOrg + 1 To RedAft
                 ' '=C6' is a fixed address. It refers to the carry-forward cell only while
                 ' RstOrg + 1 is 6.
                 If iRow = RstOrg + 1 Then
-                    CType(.Cells(iRow, 4), Range).Value = ""
-                    CType(.Cells(iRow, 5), Range).Formula = "=C6"
+                    .Cells(iRow, 4).Value = ""
+                    .Cells(iRow, 5).Formula = "=C6"
                 Else
-                    If CType(.Cells(iRow, 3), Range).HasFormula Then
-                        avlfund = CType(.Cells(iRow, 3), Range).Formula
+                    If .Cells(iRow, 3).HasFormula Then
+                        avlfund = .Cells(iRow, 3).Formula
                         ' Same capital-C substitution as in ArrangeActMonthlyRst, writing into
                         ' columns D and E.
-                        CType(.Cells(iRow, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
-                        CType(.Cells(iRow, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+                        .Cells(iRow, 4).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+                        .Cells(iRow, 5).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
                     Else
                         strTemp = CStr(iRow)
-                        CType(.Cells(iRow, 4), Range).Formula = Replace(tranCumul, "+", strTemp, 1, -1, CompareMethod.Binary)
-                        CType(.Cells(iRow, 5), Range).Formula = Replace(tranCumF, "+", strTemp, 1, -1, CompareMethod.Binary)
+                        .Cells(iRow, 4).Formula = Replace(tranCumul, "+", strTemp, 1, -1, CompareMethod.Binary)
+                        .Cells(iRow, 5).Formula = Replace(tranCumF, "+", strTemp, 1, -1, CompareMethod.Binary)
                     End If
                 End If
             Next iRow
             For iRow = EstAft + 1 To EedAft
-                If CType(.Cells(iRow, 3), Range).HasFormula Then
-                    avlfund = CType(.Cells(iRow, 3), Range).Formula
-                    CType(.Cells(iRow, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
-                    CType(.Cells(iRow, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+                If .Cells(iRow, 3).HasFormula Then
+                    avlfund = .Cells(iRow, 3).Formula
+                    .Cells(iRow, 4).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+                    .Cells(iRow, 5).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
                 Else
                     strTemp = CStr(iRow)
-                    CType(.Cells(iRow, 4), Range).Formula = Replace(tranCumul, "+", strTemp, 1, -1, CompareMethod.Binary)
-                    CType(.Cells(iRow, 5), Range).Formula = Replace(tranCumF, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    .Cells(iRow, 4).Formula = Replace(tranCumul, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    .Cells(iRow, 5).Formula = Replace(tranCumF, "+", strTemp, 1, -1, CompareMethod.Binary)
                 End If
             Next iRow
-            avlfund = CType(.Cells(DifAft, 3), Range).Formula
-            CType(.Cells(DifAft, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
-            CType(.Cells(DifAft, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+            avlfund = .Cells(DifAft, 3).Formula
+            .Cells(DifAft, 4).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+            .Cells(DifAft, 5).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
             ' Below DifAft, formulas that reach another sheet are recalculated and stored as
             ' values, so clearing the setting sheets later cannot change them.
             If endRow > DifAft Then
@@ -943,7 +943,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
                     If myCell.HasFormula Then
                         avlfund = myCell.Formula
                         If InStr(avlfund, "!") <> 0 Then
-                            With CType(.Cells(myCell.Row, myCell.Column), Range)
+                            With .Cells(myCell.Row, myCell.Column)
                                 .Formula = avlfund
                                 .Calculate()
                                 .Value = .Value
@@ -954,11 +954,11 @@ Partial Friend Class ButtonOfMasterSheet2Event
             End If
             ' Formulas in columns A to F are hidden down to DifAft. Column F of the result
             ' rows stays unlocked for entry once the sheet is protected.
-            CType(.Range(.Cells(1, 1), .Cells(DifAft, 6)), Range).FormulaHidden = True
-            With CType(.Range(.Cells(RstOrg + 1, 6), .Cells(RedAft, 6)), Range)
+            .Range(.Cells(1, 1), .Cells(DifAft, 6)).FormulaHidden = True
+            With .Range(.Cells(RstOrg + 1, 6), .Cells(RedAft, 6))
                 .Locked = False : .FormulaHidden = False
             End With
-            With CType(.Range(.Cells(EstAft + 1, 6), .Cells(DifAft, 6)), Range)
+            With .Range(.Cells(EstAft + 1, 6), .Cells(DifAft, 6))
                 .Locked = False : .FormulaHidden = False
             End With
             ' The sheet is made visible only so it can be activated and A1 selected; it is
@@ -990,7 +990,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Dim tranCumulF As String = "=SUM(" & RepMonthlyAct & "!$E$+:$J$+)"
         Dim incDec As String = "=D+-C+"
         UnprotectSheet(RepInterimRst)
-        Dim e As Worksheet = CType(MyBook.Sheets(RepInterimRst), Worksheet)
+        Dim e As Worksheet = MyBook.Sheets(RepInterimRst)
         DeleteAllShapes(e, "All")
         ProtectSheet(RepInterimRst)
         CopyCellsAll(SetRepInterimRst, RepInterimRst)
@@ -999,18 +999,18 @@ Partial Friend Class ButtonOfMasterSheet2Event
         '中間報告（前半６ヵ月）
         With e
             Dim curFUND, rFundCode, rMonthCode As String
-            CType(.Cells, Range).Font.Name = FontName
-            rFundCode = CType(.Range("N2"), Range).Value
-            rMonthCode = CType(.Range("O2"), Range).Value
+            .Cells.Font.Name = FontName
+            rFundCode = .Range("N2").Value
+            rMonthCode = .Range("O2").Value
             curFUND = rFundCode & "&"""
             rMonthCode = """" & rMonthCode
-            nCount = CType(.Range("P2"), Range).Value
-            field = CType(.Range("Q2"), Range).Value
+            nCount = .Range("P2").Value
+            field = .Range("Q2").Value
             Dim curFound As String = ""
             For iRow = 1 To nCount
                 iCol = iRow + 2
-                If field = CStr(CType(.Range("Q" & CStr(iCol)), Range).Value) Then
-                    curFound = CType(.Range("Q" & CStr(iCol)), Range).Formula
+                If field = CStr(.Range("Q" & CStr(iCol)).Value) Then
+                    curFound = .Range("Q" & CStr(iCol)).Formula
                     curFound = Replace(curFound, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
                     curFound = Replace(curFound, curFUND, rMonthCode, 1, -1, CompareMethod.Binary)
                     Exit For
@@ -1018,16 +1018,16 @@ Partial Friend Class ButtonOfMasterSheet2Event
             Next iRow
             ' F1 is taken from the sheet's own formula rather than from a lookup list, with
             ' the same two substitutions applied.
-            avlfund = CType(.Range("F1"), Range).Formula
+            avlfund = .Range("F1").Formula
             avlfund = Replace(avlfund, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
             avlfund = Replace(avlfund, curFUND, rMonthCode, 1, -1, CompareMethod.Binary)
-            nCount = CType(.Range("R2"), Range).Value
-            field = CType(.Range("S2"), Range).Value
+            nCount = .Range("R2").Value
+            field = .Range("S2").Value
             Dim durFound As String = ""
             For iRow = 1 To nCount
                 iCol = iRow + 2
-                If field = CStr(CType(.Range("S" & CStr(iCol)), Range).Value) Then
-                    durFound = CType(.Range("S" & CStr(iCol)), Range).Formula
+                If field = CStr(.Range("S" & CStr(iCol)).Value) Then
+                    durFound = .Range("S" & CStr(iCol)).Formula
                     durFound = Replace(durFound, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
                     durFound = Replace(durFound, curFUND, rMonthCode, 1, -1, CompareMethod.Binary)
                     Exit For
@@ -1035,13 +1035,13 @@ Partial Friend Class ButtonOfMasterSheet2Event
             Next iRow
             .Range("A1:F5").FormulaHidden = False
             ' E1, F1 and E2 are computed once and stored as values.
-            With CType(.Range("E1"), Range)
+            With .Range("E1")
                 .Formula = curFound : .Calculate() : .Value = .Value
             End With
-            With CType(.Range("F1"), Range)
+            With .Range("F1")
                 .Formula = avlfund : .Calculate() : .Value = .Value
             End With
-            With CType(.Range("E2"), Range)
+            With .Range("E2")
                 .Formula = durFound : .Calculate() : .Value = .Value
             End With
             .Range("A1:F5").FormulaHidden = True
@@ -1049,46 +1049,46 @@ Partial Friend Class ButtonOfMasterSheet2Event
             DeleteAllShapes(e, "Special Figure 1")
             Dim endRow As Integer
             MakeSheetFromTemplate(RepInterimRst, 6, endRow)
-            CType(.Cells(RstOrg + 1, 3), Range).Value = totalCarriedForward
+            .Cells(RstOrg + 1, 3).Value = totalCarriedForward
             For iRow = RstOrg + 1 To RedAft
                 strTemp = CStr(iRow)
                 If iRow = RstOrg + 1 Then
                     strTemp = CStr(iRow)
-                    CType(.Cells(iRow, 4), Range).Formula = "=C6"
-                    CType(.Cells(iRow, 5), Range).Formula = Replace(incDec, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    .Cells(iRow, 4).Formula = "=C6"
+                    .Cells(iRow, 5).Formula = Replace(incDec, "+", strTemp, 1, -1, CompareMethod.Binary)
                 Else
-                    If CType(.Cells(iRow, 3), Range).HasFormula Then
-                        avlfund = CType(.Cells(iRow, 3), Range).Formula
-                        CType(.Cells(iRow, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
-                        CType(.Cells(iRow, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+                    If .Cells(iRow, 3).HasFormula Then
+                        avlfund = .Cells(iRow, 3).Formula
+                        .Cells(iRow, 4).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+                        .Cells(iRow, 5).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
                     Else
                         strTemp = CStr(iRow)
-                        CType(.Cells(iRow, 4), Range).Formula = Replace(tranCumulF, "+", strTemp, 1, -1, CompareMethod.Binary)
-                        CType(.Cells(iRow, 5), Range).Formula = Replace(incDec, "+", strTemp, 1, -1, CompareMethod.Binary)
+                        .Cells(iRow, 4).Formula = Replace(tranCumulF, "+", strTemp, 1, -1, CompareMethod.Binary)
+                        .Cells(iRow, 5).Formula = Replace(incDec, "+", strTemp, 1, -1, CompareMethod.Binary)
                     End If
                 End If
             Next iRow
             For iRow = EstAft + 1 To EedAft
-                If CType(.Cells(iRow, 3), Range).HasFormula Then
-                    avlfund = CType(.Cells(iRow, 3), Range).Formula
-                    CType(.Cells(iRow, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
-                    CType(.Cells(iRow, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+                If .Cells(iRow, 3).HasFormula Then
+                    avlfund = .Cells(iRow, 3).Formula
+                    .Cells(iRow, 4).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+                    .Cells(iRow, 5).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
                 Else
                     strTemp = CStr(iRow)
-                    CType(.Cells(iRow, 4), Range).Formula = Replace(tranCumulF, "+", strTemp, 1, -1, CompareMethod.Binary)
-                    CType(.Cells(iRow, 5), Range).Formula = Replace(incDec, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    .Cells(iRow, 4).Formula = Replace(tranCumulF, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    .Cells(iRow, 5).Formula = Replace(incDec, "+", strTemp, 1, -1, CompareMethod.Binary)
                 End If
             Next iRow
-            avlfund = CType(.Cells(DifAft, 3), Range).Formula
-            CType(.Cells(DifAft, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
-            CType(.Cells(DifAft, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+            avlfund = .Cells(DifAft, 3).Formula
+            .Cells(DifAft, 4).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+            .Cells(DifAft, 5).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
             If endRow > DifAft Then
                 Dim cRange As Range = .Range(.Cells(DifAft + 1, 1), .Cells(endRow, 6))
                 For Each myCell As Range In cRange
                     If myCell.HasFormula Then
                         avlfund = myCell.Formula
                         If InStr(avlfund, "!") <> 0 Then
-                            With CType(.Cells(myCell.Row, myCell.Column), Range)
+                            With .Cells(myCell.Row, myCell.Column)
                                 .Formula = avlfund
                                 .Calculate()
                                 .Value = .Value
@@ -1097,11 +1097,11 @@ Partial Friend Class ButtonOfMasterSheet2Event
                     End If
                 Next myCell
             End If
-            CType(.Range(.Cells(1, 1), .Cells(DifAft, 6)), Range).FormulaHidden = True
-            With CType(.Range(.Cells(RstOrg + 1, 6), .Cells(RedAft, 6)), Range)
+            .Range(.Cells(1, 1), .Cells(DifAft, 6)).FormulaHidden = True
+            With .Range(.Cells(RstOrg + 1, 6), .Cells(RedAft, 6))
                 .Locked = False : .FormulaHidden = False
             End With
-            With CType(.Range(.Cells(EstAft + 1, 6), .Cells(DifAft, 6)), Range)
+            With .Range(.Cells(EstAft + 1, 6), .Cells(DifAft, 6))
                 .Locked = False : .FormulaHidden = False
             End With
             MyApp.PrintCommunication = False
@@ -1126,7 +1126,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Dim bxinb As String = "=D+-C+"
         '年度決算
         UnprotectSheet(RepAnnualRst)
-        Dim e As Worksheet = CType(MyBook.Sheets(RepAnnualRst), Worksheet)
+        Dim e As Worksheet = MyBook.Sheets(RepAnnualRst)
         DeleteAllShapes(e, "All")
         ProtectSheet(RepAnnualRst)
         CopyCellsAll(SetRepAnnualRst, RepAnnualRst)
@@ -1134,46 +1134,46 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Dim field, strTemp As String
         With e
             Dim curFUND, rFundCode, rMonthCode As String
-            CType(.Cells, Range).Font.Name = FontName
-            rFundCode = CType(.Range("N2"), Range).Value
-            rMonthCode = CType(.Range("O2"), Range).Value
+            .Cells.Font.Name = FontName
+            rFundCode = .Range("N2").Value
+            rMonthCode = .Range("O2").Value
             curFUND = rFundCode & "&"""
             rMonthCode = """" & rMonthCode
-            nCount = CType(.Range("P2"), Range).Value
-            field = CType(.Range("Q2"), Range).Value
+            nCount = .Range("P2").Value
+            field = .Range("Q2").Value
             Dim curFound As String = ""
             For iRow = 1 To nCount
                 iCol = iRow + 2
-                If field = CStr(CType(.Range("Q" & CStr(iCol)), Range).Value) Then
-                    curFound = CType(.Range("Q" & CStr(iCol)), Range).Formula
+                If field = CStr(.Range("Q" & CStr(iCol)).Value) Then
+                    curFound = .Range("Q" & CStr(iCol)).Formula
                     curFound = Replace(curFound, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
                     curFound = Replace(curFound, curFUND, rMonthCode, 1, -1, CompareMethod.Binary)
                     Exit For
                 End If
             Next iRow
-            avlfund = CType(.Range("F1"), Range).Formula
+            avlfund = .Range("F1").Formula
             avlfund = Replace(avlfund, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
             avlfund = Replace(avlfund, curFUND, rMonthCode, 1, -1, CompareMethod.Binary)
-            nCount = CType(.Range("R2"), Range).Value
-            field = CType(.Range("S2"), Range).Value
+            nCount = .Range("R2").Value
+            field = .Range("S2").Value
             Dim durFound As String = ""
             For iRow = 1 To nCount
                 iCol = iRow + 2
-                If field = CStr(CType(.Range("S" & CStr(iCol)), Range).Value) Then
-                    durFound = CType(.Range("S" & CStr(iCol)), Range).Formula
+                If field = CStr(.Range("S" & CStr(iCol)).Value) Then
+                    durFound = .Range("S" & CStr(iCol)).Formula
                     durFound = Replace(durFound, SetRepMonthlyAct, RepMonthlyAct, 1, -1, CompareMethod.Binary)
                     durFound = Replace(durFound, curFUND, rMonthCode, 1, -1, CompareMethod.Binary)
                     Exit For
                 End If
             Next iRow
             .Range("A1:F5").FormulaHidden = False
-            With CType(.Range("E1"), Range)
+            With .Range("E1")
                 .Formula = curFound : .Calculate() : .Value = .Value
             End With
-            With CType(.Range("F1"), Range)
+            With .Range("F1")
                 .Formula = avlfund : .Calculate() : .Value = .Value
             End With
-            With CType(.Range("E2"), Range)
+            With .Range("E2")
                 .Formula = durFound : .Calculate() : .Value = .Value
             End With
             .Range("A1:F5").FormulaHidden = True
@@ -1181,45 +1181,45 @@ Partial Friend Class ButtonOfMasterSheet2Event
             DeleteAllShapes(e, "Special Figure 1")
             Dim endRow As Integer
             MakeSheetFromTemplate(RepAnnualRst, 6, endRow)
-            CType(.Cells(RstOrg + 1, 3), Range).Value = totalCarriedForward
+            .Cells(RstOrg + 1, 3).Value = totalCarriedForward
             For iRow = RstOrg + 1 To RedAft
                 If iRow = RstOrg + 1 Then
                     strTemp = CStr(iRow)
-                    CType(.Cells(iRow, 4), Range).Formula = "=C6"
-                    CType(.Cells(iRow, 5), Range).Formula = Replace(bxinb, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    .Cells(iRow, 4).Formula = "=C6"
+                    .Cells(iRow, 5).Formula = Replace(bxinb, "+", strTemp, 1, -1, CompareMethod.Binary)
                 Else
-                    If CType(.Cells(iRow, 3), Range).HasFormula Then
-                        avlfund = CType(.Cells(iRow, 3), Range).Formula
-                        CType(.Cells(iRow, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
-                        CType(.Cells(iRow, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+                    If .Cells(iRow, 3).HasFormula Then
+                        avlfund = .Cells(iRow, 3).Formula
+                        .Cells(iRow, 4).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+                        .Cells(iRow, 5).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
                     Else
                         strTemp = CStr(iRow)
-                        CType(.Cells(iRow, 4), Range).Formula = Replace(boxB, "+", strTemp, 1, -1, CompareMethod.Binary)
-                        CType(.Cells(iRow, 5), Range).Formula = Replace(bxinb, "+", strTemp, 1, -1, CompareMethod.Binary)
+                        .Cells(iRow, 4).Formula = Replace(boxB, "+", strTemp, 1, -1, CompareMethod.Binary)
+                        .Cells(iRow, 5).Formula = Replace(bxinb, "+", strTemp, 1, -1, CompareMethod.Binary)
                     End If
                 End If
             Next iRow
             For iRow = EstAft + 1 To EedAft
-                If CType(.Cells(iRow, 3), Range).HasFormula Then
-                    avlfund = CType(.Cells(iRow, 3), Range).Formula
-                    CType(.Cells(iRow, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
-                    CType(.Cells(iRow, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+                If .Cells(iRow, 3).HasFormula Then
+                    avlfund = .Cells(iRow, 3).Formula
+                    .Cells(iRow, 4).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+                    .Cells(iRow, 5).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
                 Else
                     strTemp = CStr(iRow)
-                    CType(.Cells(iRow, 4), Range).Formula = Replace(boxB, "+", strTemp, 1, -1, CompareMethod.Binary)
-                    CType(.Cells(iRow, 5), Range).Formula = Replace(bxinb, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    .Cells(iRow, 4).Formula = Replace(boxB, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    .Cells(iRow, 5).Formula = Replace(bxinb, "+", strTemp, 1, -1, CompareMethod.Binary)
                 End If
             Next iRow
-            avlfund = CType(.Cells(DifAft, 3), Range).Formula
-            CType(.Cells(DifAft, 4), Range).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
-            CType(.Cells(DifAft, 5), Range).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
+            avlfund = .Cells(DifAft, 3).Formula
+            .Cells(DifAft, 4).Formula = Replace(avlfund, "C", "D", 1, -1, CompareMethod.Binary)
+            .Cells(DifAft, 5).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
             If endRow > DifAft Then
                 Dim cRange As Range = .Range(.Cells(DifAft + 1, 1), .Cells(endRow, 6))
                 For Each myCell As Range In cRange
                     If myCell.HasFormula Then
                         avlfund = myCell.Formula
                         If InStr(avlfund, "!") <> 0 Then
-                            With CType(.Cells(myCell.Row, myCell.Column), Range)
+                            With .Cells(myCell.Row, myCell.Column)
                                 .Formula = avlfund
                                 .Calculate()
                                 .Value = .Value
@@ -1228,11 +1228,11 @@ Partial Friend Class ButtonOfMasterSheet2Event
                     End If
                 Next myCell
             End If
-            CType(.Range(.Cells(1, 1), .Cells(DifAft, 6)), Range).FormulaHidden = True
-            With CType(.Range(.Cells(RstOrg + 1, 6), .Cells(RedAft, 6)), Range)
+            .Range(.Cells(1, 1), .Cells(DifAft, 6)).FormulaHidden = True
+            With .Range(.Cells(RstOrg + 1, 6), .Cells(RedAft, 6))
                 .Locked = False : .FormulaHidden = False
             End With
-            With CType(.Range(.Cells(EstAft + 1, 6), .Cells(DifAft, 6)), Range)
+            With .Range(.Cells(EstAft + 1, 6), .Cells(DifAft, 6))
                 .Locked = False : .FormulaHidden = False
             End With
             MyApp.PrintCommunication = False
@@ -1251,19 +1251,19 @@ Partial Friend Class ButtonOfMasterSheet2Event
     ''' </summary>
     Private Sub HideReportSettingSheets()
         UnprotectSheet(SetRepMonthlyRst)
-        Dim wsMonthly As Worksheet = CType(MyBook.Sheets(SetRepMonthlyRst), Worksheet)
+        Dim wsMonthly As Worksheet = MyBook.Sheets(SetRepMonthlyRst)
         DeleteAllShapes(wsMonthly, "All")
-        CType(wsMonthly.Cells, Range).Clear()
+        wsMonthly.Cells.Clear()
         ProtectSheet(SetRepMonthlyRst)
         UnprotectSheet(SetRepInterimRst)
-        Dim wsInterim As Worksheet = CType(MyBook.Sheets(SetRepInterimRst), Worksheet)
+        Dim wsInterim As Worksheet = MyBook.Sheets(SetRepInterimRst)
         DeleteAllShapes(wsInterim, "All")
-        CType(wsInterim.Cells, Range).Clear()
+        wsInterim.Cells.Clear()
         ProtectSheet(SetRepInterimRst)
         UnprotectSheet(SetRepAnnualRst)
-        Dim wsAnnual As Worksheet = CType(MyBook.Sheets(SetRepAnnualRst), Worksheet)
+        Dim wsAnnual As Worksheet = MyBook.Sheets(SetRepAnnualRst)
         DeleteAllShapes(wsAnnual, "All")
-        CType(wsAnnual.Cells, Range).Clear()
+        wsAnnual.Cells.Clear()
         ProtectSheet(SetRepAnnualRst)
         wsMonthly.Visible = XlSheetVisibility.xlSheetVeryHidden
         wsInterim.Visible = XlSheetVisibility.xlSheetVeryHidden
@@ -1291,12 +1291,12 @@ Partial Friend Class ButtonOfMasterSheet2Event
         ' Block 1 starts at row 7. The row above each block holds its entry count in column 5
         ' and the new list's count in column 7.
         startRow(0) = 7
-        Dim e As Worksheet = CType(MyBook.Sheets(WshtReplaceMaster), Worksheet)
+        Dim e As Worksheet = MyBook.Sheets(WshtReplaceMaster)
         Dim idx, idr As Integer
         With e
             For idx = 0 To 2
-                nData(idx) = CType(.Cells(startRow(idx) - 1, 5), Range).Value
-                nRow = CType(.Cells(startRow(idx) - 1, 7), Range).Value
+                nData(idx) = .Cells(startRow(idx) - 1, 5).Value
+                nRow = .Cells(startRow(idx) - 1, 7).Value
                 With .Range(.Cells(startRow(idx) + 1, 5), .Cells(startRow(idx) + nData(idx), 5))
                     ' All mapping cells are reset to the plain fill first, so pink marks only
                     ' this check's failures.
@@ -1372,7 +1372,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             ' e still refers to the replacement-master sheet from the check above, so this
             ' clears that sheet. It runs after MakeReportCover(2), which reads it.
             With e
-                With CType(.Cells, Range)
+                With .Cells
                     .Clear()
                 End With
                 DeleteAllShapes(e, "All")
@@ -1380,7 +1380,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             End With
             ProtectSheet(WshtReplaceMaster)
             'マスター読込
-            e = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+            e = MyBook.Sheets(WshtNewMaster)
             e.Activate()
             'メニュー閉じ
             InstMenuNewM.Close() : NewMButtonEventCollection = Nothing
@@ -1394,7 +1394,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             '年度報告書設定関連非表示
             HideReportSettingSheets()
             'シート調整
-            e = CType(MyBook.Sheets(WshtAccount), Worksheet)
+            e = MyBook.Sheets(WshtAccount)
             e.Activate()
             'メニュー表示
             ShowOrHideMenuForm()
@@ -1420,7 +1420,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Dim replCode() As MasterConversionData
         lowerBound = LBound(cnvArray) : upperBound = UBound(cnvArray)
         ReDim replCode(AcctCur - 1)
-        Dim e As Worksheet = CType(MyBook.Sheets(WshtAccount), Worksheet)
+        Dim e As Worksheet = MyBook.Sheets(WshtAccount)
         With e
             For idx = 0 To AcctCur - 1
                 iCode = CType(.Cells(AcctSt + idx, 19).Value, Integer)
@@ -1443,9 +1443,9 @@ Partial Friend Class ButtonOfMasterSheet2Event
             For idx = 0 To AcctCur - 1
                 ' A row whose code has no mapping keeps the record's defaults, so code 0 and
                 ' an empty account and item are written.
-                CType(.Cells(AcctSt + idx, 4), Range).Value = replCode(idx).NewAcct
-                CType(.Cells(AcctSt + idx, 5), Range).Value = replCode(idx).NewItem
-                CType(.Cells(AcctSt + idx, 19), Range).Value = replCode(idx).NewCode
+                .Cells(AcctSt + idx, 4).Value = replCode(idx).NewAcct
+                .Cells(AcctSt + idx, 5).Value = replCode(idx).NewItem
+                .Cells(AcctSt + idx, 19).Value = replCode(idx).NewCode
             Next idx
         End With
         e.Dispose()
@@ -1465,9 +1465,9 @@ Partial Friend Class ButtonOfMasterSheet2Event
         StartSpeedup()
         '暫定マスター削除
         UnprotectSheet(WshtReplaceMaster)
-        Dim e As Worksheet = CType(MyBook.Sheets(WshtReplaceMaster), Worksheet)
+        Dim e As Worksheet = MyBook.Sheets(WshtReplaceMaster)
         With e
-            With CType(.Cells, Range)
+            With .Cells
                 .Clear()
             End With
             DeleteAllShapes(e, "All")
@@ -1475,7 +1475,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
         End With
         ProtectSheet(WshtReplaceMaster)
         'マスター読込
-        e = CType(MyBook.Sheets(WshtNewMaster), Worksheet)
+        e = MyBook.Sheets(WshtNewMaster)
         e.Activate()
         e.Dispose()
         '新マスターコピー（マスター登録）

@@ -19,7 +19,7 @@ Partial Friend Class ButtonOfReportEvent
         Dim r As Integer
 
         Call UnprotectSheet(RepMonthlyAct)
-        sheetAct = CType(CType(MyBook, Excel._Workbook).Sheets(RepMonthlyAct), Excel.Worksheet)
+        sheetAct = MyBook.Sheets(RepMonthlyAct)
         With sheetAct
             ' An input row is keyed by its account and sub-item names. A sub-item row leaves
             ' column A blank, so the account comes from the last header above it. The months of
@@ -141,7 +141,7 @@ Partial Friend Class ButtonOfReportEvent
                 wkRange2 = .Range(.Cells(4, 1), .Cells(rowSheet, 7))
                 wkRange1.Copy()
                 wkRange2.PasteSpecial(XlPasteType.xlPasteFormats)
-                CType(MyApp, Excel._Application).CutCopyMode = CType(0, XlCutCopyMode)
+                MyApp.CutCopyMode = CType(0, XlCutCopyMode)
                 wkRange1.Dispose()
                 wkRange2.Dispose()
                 With .Range("A3:A" & rowSheet)

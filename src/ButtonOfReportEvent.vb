@@ -68,13 +68,13 @@ Partial Friend Class ButtonOfReportEvent
         dlgReportType.StartPosition = FormStartPosition.CenterScreen
         Dim dlgret As DialogResult = dlgReportType.ShowDialog()
         If dlgret = DialogResult.OK Then 'Continue if OK button is pressed.
-            Dim foldername As String = CType(MyBook, Excel._Workbook).Path & "\" & ReportDir
+            Dim foldername As String = MyBook.Path & "\" & ReportDir
             ' Dir returns an empty string when the folder is missing. The folder is created once
             ' and shared by every report.
             If FileSystem.Dir(foldername, FileAttribute.Directory).Length = 0 Then
                 MkDir(foldername)
             End If
-            SheetVal = CType(CType(MyBook, Excel._Workbook).Sheets(WshtAccount), Excel.Worksheet)
+            SheetVal = MyBook.Sheets(WshtAccount)
             With SheetVal
                 ' cRange covers AcctCur ledger rows starting at AcctSt, in columns B to S. Column
                 ' c of cRange is therefore sheet column c + 1: cVal(ir, 18) reads column S.
@@ -150,7 +150,7 @@ Partial Friend Class ButtonOfReportEvent
         Dim bRet As Boolean = True
 
         StartSpeedup()
-        strPath = CType(MyBook, Excel._Workbook).Path & "\"
+        strPath = MyBook.Path & "\"
         strExel = "月別収支報告書(" & reportMonth & ")" & Today.ToString("yyyyMMdd") & ".xlsx"
         IrcMakeBook = 0
 
@@ -161,20 +161,20 @@ Partial Friend Class ButtonOfReportEvent
 
             ' This forces a single starting sheet and restores the user's setting at once. That
             ' blank sheet anchors the first copy and is deleted later.
-            lng = CType(MyApp, Excel._Application).SheetsInNewWorkbook
-            CType(MyApp, Excel._Application).SheetsInNewWorkbook = 1
-            newBook = CType(MyApp, Excel._Application).Workbooks.Add(Excel.Enums.XlWBATemplate.xlWBATWorksheet)
-            CType(MyApp, Excel._Application).SheetsInNewWorkbook = lng
-            CType(MyApp, Excel._Application).DisplayAlerts = False
-            CType(MyApp, Excel._Application).PrintCommunication = False
+            lng = MyApp.SheetsInNewWorkbook
+            MyApp.SheetsInNewWorkbook = 1
+            newBook = MyApp.Workbooks.Add(Excel.Enums.XlWBATemplate.xlWBATWorksheet)
+            MyApp.SheetsInNewWorkbook = lng
+            MyApp.DisplayAlerts = False
+            MyApp.PrintCommunication = False
             ' This copies MyBook's cell styles into the new book so that copied sheets keep their
             ' look. Alerts are off for the merge so that no prompt stops the run.
-            unktmp = CType(newBook, Excel._Workbook).Styles.Merge(MyBook)
-            CType(MyApp, Excel._Application).PrintCommunication = True
-            CType(MyApp, Excel._Application).DisplayAlerts = True
+            unktmp = newBook.Styles.Merge(MyBook)
+            MyApp.PrintCommunication = True
+            MyApp.DisplayAlerts = True
             Call MakeMonthlyReport(cVal)
             Call UnprotectSheet(RepMonthlyRst)
-            newSheet = CType(CType(MyBook, Excel._Workbook).Sheets(RepMonthlyRst), Excel.Worksheet)
+            newSheet = MyBook.Sheets(RepMonthlyRst)
             With newSheet
                 ' D5 on the master's monthly sheet gets the chosen month and is recalculated
                 ' before the copy, so the copy starts from that month's figures.
@@ -183,24 +183,24 @@ Partial Friend Class ButtonOfReportEvent
             End With
             Call ProtectSheet(RepMonthlyRst)
             Call CopyReportSheet(MyBook, RepMonthlyAct, newBook, 1, "Before")
-            newSheet = CType(CType(newBook, Excel._Workbook).Sheets(1), Excel.Worksheet)
+            newSheet = newBook.Sheets(1)
             With newSheet
                 ' The same protection options as in ArrangeReportSheet: cells and rows stay
                 ' formattable.
                 .Protect(Nothing, Nothing, Nothing, Nothing, Nothing, True, Nothing, True)
             End With
-            lng = CType(newBook, Excel._Workbook).Sheets.Count
+            lng = newBook.Sheets.Count
             Call CopyReportSheet(MyBook, RepMonthlyRst, newBook, 1, "After")
             Call ArrangeReportSheet(newBook, RepMonthlyRst)
-            lng = CType(newBook, Excel._Workbook).Sheets.Count
-            CType(MyApp, Excel._Application).DisplayAlerts = False
+            lng = newBook.Sheets.Count
+            MyApp.DisplayAlerts = False
             ' Sheets were Act, B, then Act, Rst, B. Deleting the last sheet removes B. Rst keeps
             ' formulas that read Act, so Act stays in the book.
-            newSheet = CType(CType(newBook, Excel._Workbook).Sheets(lng), Excel.Worksheet)
+            newSheet = newBook.Sheets(lng)
             With newSheet
                 .Delete()
             End With
-            newSheet = CType(CType(newBook, Excel._Workbook).Sheets(RepMonthlyRst), Excel.Worksheet)
+            newSheet = newBook.Sheets(RepMonthlyRst)
             With newSheet
                 .Activate()
             End With
@@ -210,13 +210,13 @@ Partial Friend Class ButtonOfReportEvent
             bRet = False
             ' With DisplayAlerts off, SaveAs replaces a same-named file without asking. The name
             ' carries only the day, so a second run on the same day overwrites the first.
-            CType(newBook, Excel._Workbook).SaveAs(strPath & ReportDir & "\" & strExel)
-            CType(newBook, Excel._Workbook).Close()
-            CType(MyApp, Excel._Application).DisplayAlerts = True
+            newBook.SaveAs(strPath & ReportDir & "\" & strExel)
+            newBook.Close()
+            MyApp.DisplayAlerts = True
         Catch ex As Exception
             IrcMakeBook = -1
-            If Not newBook Is Nothing Then CType(newBook, Excel._Workbook).Close(False)
-            CType(MyApp, Excel._Application).DisplayAlerts = True
+            If Not newBook Is Nothing Then newBook.Close(False)
+            MyApp.DisplayAlerts = True
         End Try
         If bRet = True Then
             Call EndSpeedup()
@@ -237,8 +237,8 @@ Partial Friend Class ButtonOfReportEvent
         Dim toSheet As Excel.Worksheet
         Dim flg As Integer
 
-        fromSheet = CType(fromBook.Sheets(sheetName), Excel.Worksheet)
-        toSheet = CType(toBook.Sheets(sheetNo), Excel.Worksheet)
+        fromSheet = fromBook.Sheets(sheetName)
+        toSheet = toBook.Sheets(sheetNo)
         If fromBook Is MyBook Then Call UnprotectSheet(sheetName)
         flg = 0
         ' A very hidden source sheet is shown only for the copy and hidden again afterwards.
@@ -248,7 +248,7 @@ Partial Friend Class ButtonOfReportEvent
             fromSheet.Visible = XlSheetVisibility.xlSheetVisible
         End If
         CopyReportSheetTask(fromSheet, toSheet, pos)
-        CType(MyApp, Excel._Application).CutCopyMode = CType(0, XlCutCopyMode)
+        MyApp.CutCopyMode = CType(0, XlCutCopyMode)
         toSheet.Visible = XlSheetVisibility.xlSheetVisible
         toSheet.Dispose()
         If flg = 1 Then fromSheet.Visible = XlSheetVisibility.xlSheetVeryHidden
@@ -297,13 +297,13 @@ Partial Friend Class ButtonOfReportEvent
         Dim val As String
         Dim objvalidation As Excel.Validation
 
-        MastView = CType(CType(MyBook, Excel._Workbook).Sheets(sheetName), Excel.Worksheet)
+        MastView = MyBook.Sheets(sheetName)
         With MastView
             ' The title is read from the master's sheet and written into A1 of the copy.
             reportTitle = .Range("A1").Value
         End With
-        MastView = CType(CType(reportBook, Excel._Workbook).Sheets(sheetName), Excel.Worksheet)
-        bookName = CType(MyBook, Excel._Workbook).Name
+        MastView = reportBook.Sheets(sheetName)
+        bookName = MyBook.Name
         With MastView 'arrange sheet 1
             .Range("A1").Value = reportTitle
             rangeEdit = .UsedRange
@@ -394,7 +394,7 @@ Partial Friend Class ButtonOfReportEvent
         Dim bRet As Boolean = True
 
         StartSpeedup()
-        strPath = CType(MyBook, Excel._Workbook).Path & "\"
+        strPath = MyBook.Path & "\"
         strExel = "決算報告書" & Today.ToString("yyyyMMdd") & ".xlsx"
         IrcMakeBook = 0
 
@@ -403,15 +403,15 @@ Partial Friend Class ButtonOfReportEvent
         Try
             Call IsBookOpened(strExel)
 
-            lng = CType(MyApp, Excel._Application).SheetsInNewWorkbook
-            CType(MyApp, Excel._Application).SheetsInNewWorkbook = 1
-            newBook = CType(MyApp, Excel._Application).Workbooks.Add(Excel.Enums.XlWBATemplate.xlWBATWorksheet)
-            CType(MyApp, Excel._Application).SheetsInNewWorkbook = lng
-            CType(MyApp, Excel._Application).DisplayAlerts = False
-            CType(MyApp, Excel._Application).PrintCommunication = False
-            unktmp = CType(newBook, Excel._Workbook).Styles.Merge(MyBook)
-            CType(MyApp, Excel._Application).PrintCommunication = True
-            CType(MyApp, Excel._Application).DisplayAlerts = True
+            lng = MyApp.SheetsInNewWorkbook
+            MyApp.SheetsInNewWorkbook = 1
+            newBook = MyApp.Workbooks.Add(Excel.Enums.XlWBATemplate.xlWBATWorksheet)
+            MyApp.SheetsInNewWorkbook = lng
+            MyApp.DisplayAlerts = False
+            MyApp.PrintCommunication = False
+            unktmp = newBook.Styles.Merge(MyBook)
+            MyApp.PrintCommunication = True
+            MyApp.DisplayAlerts = True
             Call MakeMonthlyReport(cVal)
 
             Call CopyReportSheet(MyBook, RepMonthlyAct, newBook, 1, "Before")
@@ -419,26 +419,26 @@ Partial Friend Class ButtonOfReportEvent
             Call ArrangeReportSheet(newBook, RepInterimRst)
             Call CopyReportSheet(MyBook, RepAnnualRst, newBook, 1, "After")
             Call ArrangeReportSheet(newBook, RepAnnualRst)
-            CType(MyApp, Excel._Application).DisplayAlerts = False
+            MyApp.DisplayAlerts = False
             ' The blank starting sheet is B. The copies give Act, B, then Interim, Act, B, then
             ' Interim, Annual, Act, B. Deleting sheet 3 twice removes Act and B.
             ' ArrangeReportSheet has already turned both report sheets' used ranges into values,
             ' so removing Act leaves their figures intact.
-            newSheet = CType(CType(newBook, Excel._Workbook).Sheets(3), Excel.Worksheet)
+            newSheet = newBook.Sheets(3)
             newSheet.Delete()
-            newSheet = CType(CType(newBook, Excel._Workbook).Sheets(3), Excel.Worksheet)
+            newSheet = newBook.Sheets(3)
             newSheet.Delete()
-            newSheet = CType(CType(newBook, Excel._Workbook).Sheets(1), Excel.Worksheet)
+            newSheet = newBook.Sheets(1)
             newSheet.Activate()
             Call EndSpeedup()
             bRet = False
-            CType(newBook, Excel._Workbook).SaveAs(strPath & ReportDir & "\" & strExel)
-            CType(newBook, Excel._Workbook).Close()
-            CType(MyApp, Excel._Application).DisplayAlerts = True
+            newBook.SaveAs(strPath & ReportDir & "\" & strExel)
+            newBook.Close()
+            MyApp.DisplayAlerts = True
         Catch ex As Exception
             IrcMakeBook = -1
-            If Not newBook Is Nothing Then CType(newBook, Excel._Workbook).Close(False)
-            CType(MyApp, Excel._Application).DisplayAlerts = True
+            If Not newBook Is Nothing Then newBook.Close(False)
+            MyApp.DisplayAlerts = True
         End Try
         If bRet = True Then
             Call EndSpeedup()
@@ -477,7 +477,7 @@ Partial Friend Class ButtonOfReportEvent
         ' a full-width space, and each sheet appends its own title.
         Dim strPage As String = "&16 " & FYearStDate.ToString("yyyy年度") & "　"
         Dim excelName As String
-        strPath = CType(MyBook, Excel._Workbook).Path & "\"
+        strPath = MyBook.Path & "\"
         excelName = "会計報告書［表紙＆現金出納帳＆口座出納帳］"
         strExel = excelName & Today.ToString("yyyyMMdd") & ".xlsx"
         IrcMakeBook = 0
@@ -488,19 +488,19 @@ Partial Friend Class ButtonOfReportEvent
         Try
             Call IsBookOpened(strExel)
 
-            lng = CType(MyApp, Excel._Application).SheetsInNewWorkbook
-            CType(MyApp, Excel._Application).SheetsInNewWorkbook = 1
-            newBook = CType(MyApp, Excel._Application).Workbooks.Add(Excel.Enums.XlWBATemplate.xlWBATWorksheet)
-            CType(MyApp, Excel._Application).SheetsInNewWorkbook = lng
-            CType(MyApp, Excel._Application).DisplayAlerts = False
-            CType(MyApp, Excel._Application).PrintCommunication = False
-            unktmp = CType(newBook, Excel._Workbook).Styles.Merge(MyBook)
-            CType(MyApp, Excel._Application).PrintCommunication = True
-            CType(MyApp, Excel._Application).DisplayAlerts = True
+            lng = MyApp.SheetsInNewWorkbook
+            MyApp.SheetsInNewWorkbook = 1
+            newBook = MyApp.Workbooks.Add(Excel.Enums.XlWBATemplate.xlWBATWorksheet)
+            MyApp.SheetsInNewWorkbook = lng
+            MyApp.DisplayAlerts = False
+            MyApp.PrintCommunication = False
+            unktmp = newBook.Styles.Merge(MyBook)
+            MyApp.PrintCommunication = True
+            MyApp.DisplayAlerts = True
 
             'cover sheet  and delete columns after copy
             Call CopyReportSheet(MyBook, RepReportCover, newBook, 1, "Before")
-            newSheet = CType(CType(newBook, Excel._Workbook).Sheets(RepReportCover), Excel.Worksheet)
+            newSheet = newBook.Sheets(RepReportCover)
             ' A4 to A6 name the cash, bank and special account sheets. They are read before the
             ' columns are deleted.
             strRange(0) = newSheet.Range("A4").Value
@@ -513,15 +513,15 @@ Partial Friend Class ButtonOfReportEvent
 
             '********************************************************************
             'cash book and bank account book
-            lng = CType(newBook, Excel._Workbook).Sheets.Count
+            lng = newBook.Sheets.Count
             ' The template is copied before the blank sheet, which is then deleted, leaving Cover,
             ' Tpl.
             Call CopyReportSheet(MyBook, TplCashBank, newBook, lng, "Before")
-            lng = CType(newBook, Excel._Workbook).Sheets.Count
-            CType(MyApp, Excel._Application).DisplayAlerts = False
-            newSheet = CType(CType(newBook, Excel._Workbook).Sheets(lng), Excel.Worksheet)
+            lng = newBook.Sheets.Count
+            MyApp.DisplayAlerts = False
+            newSheet = newBook.Sheets(lng)
             newSheet.Delete()
-            CType(MyApp, Excel._Application).DisplayAlerts = True
+            MyApp.DisplayAlerts = True
 
 
             '********************************************************************
@@ -533,17 +533,17 @@ Partial Friend Class ButtonOfReportEvent
             ' Cash pivot, Tpl. The second pass adds Bank and its pivot the same way. A sheet with
             ' no rows keeps its name but gets no header and no pivot.
             Do
-                lng = CType(newBook, Excel._Workbook).Sheets.Count
-                newSheet = CType(CType(newBook, Excel._Workbook).Sheets(lng), Excel.Worksheet)
+                lng = newBook.Sheets.Count
+                newSheet = newBook.Sheets(lng)
                 Call CopyReportSheet(newBook, newSheet.Name, newBook, lng, "Before")
-                newSheet = CType(CType(newBook, Excel._Workbook).Sheets(lng), Excel.Worksheet)
+                newSheet = newBook.Sheets(lng)
                 newSheet.Name = strRange(kind - 1)
                 sts = SetCashBankData(newSheet, kind, cVal)  'write data in sheet
                 If sts > 2 Then
-                    newSheet = CType(CType(newBook, Excel._Workbook).Sheets(lng), Excel.Worksheet)
+                    newSheet = newBook.Sheets(lng)
                     ' Page-setup changes are batched while printer communication is off, and it is
                     ' switched back on right after.
-                    CType(MyApp, Excel._Application).PrintCommunication = False
+                    MyApp.PrintCommunication = False
                     With newSheet
                         If kind = 1 Then
                             .PageSetup.CenterHeader = strPage & "現金出納帳"
@@ -551,8 +551,8 @@ Partial Friend Class ButtonOfReportEvent
                             .PageSetup.CenterHeader = strPage & "口座出納帳"
                         End If
                     End With
-                    CType(MyApp, Excel._Application).PrintCommunication = True
-                    newSheetPvt = CType(CType(newBook, Excel._Workbook).Sheets.Add(Nothing, CType(newBook, Excel._Workbook).Sheets(lng)), Excel.Worksheet)
+                    MyApp.PrintCommunication = True
+                    newSheetPvt = newBook.Sheets.Add(Nothing, newBook.Sheets(lng))
                     newSheetPvt.Name = strRange(kind - 1) & "ピボット"
                     Call MakeCashBankPivot(newBook, newSheet, newSheetPvt, sts)
                 End If
@@ -561,15 +561,15 @@ Partial Friend Class ButtonOfReportEvent
 
             '********************************************************************
             'making report special account sheets
-            lng = CType(newBook, Excel._Workbook).Sheets.Count
+            lng = newBook.Sheets.Count
             ' The leftover template becomes the special account sheet. It holds two sample rows
             ' and a note, not ledger data.
-            newSheet = CType(CType(newBook, Excel._Workbook).Sheets(lng), Excel.Worksheet)
+            newSheet = newBook.Sheets(lng)
             newSheet.Name = strRange(2)
             With newSheet
-                CType(MyApp, Excel._Application).PrintCommunication = False
+                MyApp.PrintCommunication = False
                 .PageSetup.CenterHeader = strPage & "特別会計出納帳"
-                CType(MyApp, Excel._Application).PrintCommunication = True
+                MyApp.PrintCommunication = True
                 valSheet = .Range("A3:H3")
                 colSheet = .Range("A4:H4")
                 Call CopyRangeTask(valSheet, colSheet)
@@ -614,18 +614,18 @@ Partial Friend Class ButtonOfReportEvent
             End With
             '********************************************************************
 
-            CType(MyApp, Excel._Application).DisplayAlerts = False
-            newSheet = CType(CType(newBook, Excel._Workbook).Sheets(RepReportCover), Excel.Worksheet)
+            MyApp.DisplayAlerts = False
+            newSheet = newBook.Sheets(RepReportCover)
             newSheet.Activate()
             Call EndSpeedup()
             bRet = False
-            CType(newBook, Excel._Workbook).SaveAs(strPath & ReportDir & "\" & strExel)
-            CType(newBook, Excel._Workbook).Close()
-            CType(MyApp, Excel._Application).DisplayAlerts = True
+            newBook.SaveAs(strPath & ReportDir & "\" & strExel)
+            newBook.Close()
+            MyApp.DisplayAlerts = True
         Catch ex As Exception
             IrcMakeBook = -1
-            If Not newBook Is Nothing Then CType(newBook, Excel._Workbook).Close(False)
-            CType(MyApp, Excel._Application).DisplayAlerts = True
+            If Not newBook Is Nothing Then newBook.Close(False)
+            MyApp.DisplayAlerts = True
         End Try
         If bRet = True Then
             Call EndSpeedup()
@@ -709,7 +709,7 @@ Partial Friend Class ButtonOfReportEvent
                 ' Row 3's formats are pasted onto every later data row through the clipboard.
                 wkRange1.Copy()
                 wkRange2.PasteSpecial(XlPasteType.xlPasteFormats)
-                CType(MyApp, Excel._Application).CutCopyMode = CType(0, XlCutCopyMode)
+                MyApp.CutCopyMode = CType(0, XlCutCopyMode)
                 wkRange1.Dispose()
                 wkRange2.Dispose()
                 With .Range("A3:A" & rowSheet)
@@ -743,8 +743,8 @@ Partial Friend Class ButtonOfReportEvent
         Dim pvtfield As Excel.PivotField
 
         'create PivotTable
-        pvtCache = CType(reportBook, Excel._Workbook).PivotCaches.Create(Excel.Enums.XlPivotTableSourceType.xlDatabase, CType(SheetRpt0, Excel._Worksheet).Range("A2:H" & CStr(rowNo)))
-        pvtTable = pvtCache.CreatePivotTable(CType(SheetRpt1, Excel._Worksheet).Range("A1"))
+        pvtCache = reportBook.PivotCaches.Create(Excel.Enums.XlPivotTableSourceType.xlDatabase, SheetRpt0.Range("A2:H" & CStr(rowNo)))
+        pvtTable = pvtCache.CreatePivotTable(SheetRpt1.Range("A1"))
         'set PivotTable fields
         With pvtTable
             ' Fields are looked up by the header text in row 2, and PivotCaches.Create needs every
@@ -809,7 +809,7 @@ Partial Friend Class ButtonOfReportEvent
         StartSpeedup()
         Dim strPage As String = "&16 " & FYearStDate.ToString("yyyy年度") & "　"
         Dim excelName As String
-        strPath = CType(MyBook, Excel._Workbook).Path & "\"
+        strPath = MyBook.Path & "\"
         If kind = 1 Then kind2title = "収入出納帳" Else kind2title = "支出出納帳"
         excelName = "会計報告書［" & kind2title & "］"
         strExel = excelName & Today.ToString("yyyyMMdd") & ".xlsx"
@@ -821,17 +821,17 @@ Partial Friend Class ButtonOfReportEvent
         newSheetPvt4i = Nothing
         Try
             Call IsBookOpened(strExel)
-            lng = CType(MyApp, Excel._Application).SheetsInNewWorkbook
-            CType(MyApp, Excel._Application).SheetsInNewWorkbook = 1
-            newBook = CType(MyApp, Excel._Application).Workbooks.Add(Excel.Enums.XlWBATemplate.xlWBATWorksheet)
-            CType(MyApp, Excel._Application).SheetsInNewWorkbook = lng
-            CType(MyApp, Excel._Application).DisplayAlerts = False
-            CType(MyApp, Excel._Application).PrintCommunication = False
-            unktmp = CType(newBook, Excel._Workbook).Styles.Merge(MyBook)
-            CType(MyApp, Excel._Application).PrintCommunication = True
-            CType(MyApp, Excel._Application).DisplayAlerts = True
+            lng = MyApp.SheetsInNewWorkbook
+            MyApp.SheetsInNewWorkbook = 1
+            newBook = MyApp.Workbooks.Add(Excel.Enums.XlWBATemplate.xlWBATWorksheet)
+            MyApp.SheetsInNewWorkbook = lng
+            MyApp.DisplayAlerts = False
+            MyApp.PrintCommunication = False
+            unktmp = newBook.Styles.Merge(MyBook)
+            MyApp.PrintCommunication = True
+            MyApp.DisplayAlerts = True
 
-            newSheet = CType(CType(MyBook, Excel._Workbook).Sheets(RepReportCover), Excel.Worksheet)
+            newSheet = MyBook.Sheets(RepReportCover)
             If kind = 1 Then
                 itemMax = newSheet.Range("D3").Value
                 muchecked = CInt(newSheet.Range("D4").Value) - 1
@@ -871,63 +871,63 @@ Partial Friend Class ButtonOfReportEvent
                     acctSorted(Nacct + 1) = 0
                 End If
             End With
-            lng = CType(newBook, Excel._Workbook).Sheets.Count
+            lng = newBook.Sheets.Count
             Call CopyReportSheet(MyBook, TplAccount, newBook, lng, "Before")
             lng = lng + 1
-            CType(MyApp, Excel._Application).DisplayAlerts = False
-            newSheetData = CType(CType(newBook, Excel._Workbook).Sheets(lng), Excel.Worksheet)
+            MyApp.DisplayAlerts = False
+            newSheetData = newBook.Sheets(lng)
             newSheetData.Delete()
-            CType(MyApp, Excel._Application).DisplayAlerts = True
+            MyApp.DisplayAlerts = True
 
-            lng = CType(newBook, Excel._Workbook).Sheets.Count
-            newSheetData = CType(CType(newBook, Excel._Workbook).Sheets(lng), Excel.Worksheet)
+            lng = newBook.Sheets.Count
+            newSheetData = newBook.Sheets(lng)
             newSheetData.Name = acctStAndEdCode(0, 0)
             sts = SetAccountData(newSheetData, kind, cVal, subkind)
             If sts > 2 Then
                 With newSheetData
-                    CType(MyApp, Excel._Application).PrintCommunication = False
+                    MyApp.PrintCommunication = False
                     .PageSetup.CenterHeader = strPage & kind2title
-                    CType(MyApp, Excel._Application).PrintCommunication = True
+                    MyApp.PrintCommunication = True
                 End With
-                newSheetPvt = CType(CType(newBook, Excel._Workbook).Sheets.Add(Nothing, newSheetData), Excel.Worksheet)
+                newSheetPvt = newBook.Sheets.Add(Nothing, newSheetData)
                 newSheetPvt.Name = acctStAndEdCode(0, 0) & "(科目別ピボット)"
                 ' A second pivot, by sub-item, is added after the first only when subkind is
                 ' nonzero after SetAccountData.
                 If subkind <> 0 Then
-                    lng = CType(newBook, Excel._Workbook).Sheets.Count
-                    newSheetPvt4i = CType(CType(newBook, Excel._Workbook).Sheets.Add(Nothing, newSheetPvt), Excel.Worksheet)
+                    lng = newBook.Sheets.Count
+                    newSheetPvt4i = newBook.Sheets.Add(Nothing, newSheetPvt)
                     newSheetPvt4i.Name = acctStAndEdCode(0, 0) & "(補助科目別ピボット)"
                 End If
                 Call MakeAccountPivot(newBook, newSheetData, newSheetPvt, newSheetPvt4i, subkind, sts)
-                lng = CType(newBook, Excel._Workbook).Sheets.Count
+                lng = newBook.Sheets.Count
                 Call CopyReportSheet(newBook, acctStAndEdCode(0, 0), newBook, lng, "After")
-                newSheetData = CType(CType(newBook, Excel._Workbook).Sheets(acctStAndEdCode(0, 0)), Excel.Worksheet)
+                newSheetData = newBook.Sheets(acctStAndEdCode(0, 0))
                 With newSheetData
                     .Range("I:K").ClearContents()
                 End With
                 Call MakeEachAccountSheet(kind, newBook, sts, acctStAndEdCode, acctSorted, Nacct)
-                CType(MyApp, Excel._Application).DisplayAlerts = False
-                lng = CType(newBook, Excel._Workbook).Sheets.Count
-                newSheetData = CType(CType(newBook, Excel._Workbook).Sheets(lng), Excel.Worksheet)
+                MyApp.DisplayAlerts = False
+                lng = newBook.Sheets.Count
+                newSheetData = newBook.Sheets(lng)
                 newSheetData.Delete()
 
-                newSheetData = CType(CType(newBook, Excel._Workbook).Sheets(acctStAndEdCode(0, 0)), Excel.Worksheet)
+                newSheetData = newBook.Sheets(acctStAndEdCode(0, 0))
                 newSheetData.Activate()
                 Call EndSpeedup()
                 bRet = False
-                CType(newBook, Excel._Workbook).SaveAs(strPath & ReportDir & "\" & strExel)
-                CType(newBook, Excel._Workbook).Close()
-                CType(MyApp, Excel._Application).DisplayAlerts = True
+                newBook.SaveAs(strPath & ReportDir & "\" & strExel)
+                newBook.Close()
+                MyApp.DisplayAlerts = True
             Else
                 ' When there are no data rows, the book is closed unsaved and 1 is returned, which
                 ' the caller reports as no data. bRet stays True, so speed-up is ended after Try.
-                CType(newBook, Excel._Workbook).Close(False)
+                newBook.Close(False)
                 IrcMakeBook = 1
             End If
         Catch ex As Exception
             IrcMakeBook = -1
-            If Not newBook Is Nothing Then CType(newBook, Excel._Workbook).Close(False)
-            CType(MyApp, Excel._Application).DisplayAlerts = True
+            If Not newBook Is Nothing Then newBook.Close(False)
+            MyApp.DisplayAlerts = True
         End Try
         If bRet = True Then Call EndSpeedup()
         If Not newSheet Is Nothing Then newSheet.Dispose()
@@ -945,8 +945,8 @@ Partial Friend Class ButtonOfReportEvent
 
 
         'create PivotTable
-        pvtCache = CType(reportBook, Excel._Workbook).PivotCaches.Create(Excel.Enums.XlPivotTableSourceType.xlDatabase, CType(wkSheetRpt0, Excel._Worksheet).Range("A2:G" & CStr(rowNo)))
-        pvtTable = pvtCache.CreatePivotTable(CType(wkSheetRpt1, Excel._Worksheet).Range("A1"))
+        pvtCache = reportBook.PivotCaches.Create(Excel.Enums.XlPivotTableSourceType.xlDatabase, wkSheetRpt0.Range("A2:G" & CStr(rowNo)))
+        pvtTable = pvtCache.CreatePivotTable(wkSheetRpt1.Range("A1"))
         'set PivotTable fields
         With pvtTable
             pvtfield = .PivotFields(wkSheetRpt0.Cells(2, 1).Value)
@@ -973,7 +973,7 @@ Partial Friend Class ButtonOfReportEvent
 
         If iexItem <> 0 Then
             ' The second table reuses the same cache and adds column 4 as a second column field.
-            pvtTable = pvtCache.CreatePivotTable(CType(wkSheetRpt2, Excel._Worksheet).Range("A1"))
+            pvtTable = pvtCache.CreatePivotTable(wkSheetRpt2.Range("A1"))
             With pvtTable
                 pvtfield = .PivotFields(wkSheetRpt0.Cells(2, 1).Value)
                 pvtfield.Orientation = XlPivotFieldOrientation.xlRowField
@@ -1021,8 +1021,8 @@ Partial Friend Class ButtonOfReportEvent
         Dim nameAccount As String
         Dim saveStDot As Integer
 
-        lng = CType(reportBook, Excel._Workbook).Sheets.Count
-        sheetMain = CType(reportBook.Sheets(lng), Excel.Worksheet)
+        lng = reportBook.Sheets.Count
+        sheetMain = reportBook.Sheets(lng)
         ' Account sheets are copied before sheetMain, so it stays last throughout and its row
         ' numbers hold on every pass.
         Call SortAccountData(sheetMain, rowNo, acctArray, nAcct)
@@ -1047,9 +1047,9 @@ Partial Friend Class ButtonOfReportEvent
                 Call GetAccountRegion(sheetMain, AcctKei, AcctHojo, rowWrite, rowNo, rowFromSt, rowFromEd)
             End If
             If rowFromSt <> 0 Then
-                lng = CType(reportBook, Excel._Workbook).Sheets.Count
+                lng = reportBook.Sheets.Count
                 Call CopyReportSheet(reportBook, sheetMain.Name, reportBook, lng, "Before")
-                sheetEach = CType(CType(reportBook, Excel._Workbook).Sheets(lng), Excel.Worksheet)
+                sheetEach = reportBook.Sheets(lng)
                 nameAccount = Trim(acctArray(ir, 0))
                 saveStDot = InStr(nameAccount, " ")
                 ' Only the part before the first half-width space names the sheet, so "Dues
@@ -1102,7 +1102,7 @@ Partial Friend Class ButtonOfReportEvent
                         End With
                     End If
                     .Range("I:K").ClearContents()
-                    CType(MyApp, Excel._Application).Goto(.Range("A1"), True)
+                    MyApp.Goto(.Range("A1"), True)
                     .Rows(3).Select()
                     .Range("A1").Select()
                 End With

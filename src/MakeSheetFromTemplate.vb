@@ -39,7 +39,7 @@ Friend Module ReportTemplateModule
     ''' Columns D to col of every line are left empty for the caller.
     ''' </summary>
     Friend Sub MakeSheetFromTemplate(ByVal sheetName As String, ByVal col As Integer, ByRef endRow As Integer)
-        Dim e As Worksheet = CType(MyBook.Sheets(sheetName), Worksheet)
+        Dim e As Worksheet = MyBook.Sheets(sheetName)
         SetReportLayout()
         Dim nRevenue As Integer = RedAft - RstOrg - 2
         Dim nExpenditure As Integer = EedAft - EstAft - 2

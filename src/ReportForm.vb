@@ -18,7 +18,7 @@ Friend Class ReportForm
         ReportBox5.Checked = False
 
         'コンボボックスのラベル数と各シートのセル数に合わせる
-        Dim WshtRep As Worksheet = CType(MyBook.Sheets(RepMonthlyAct), Worksheet)
+        Dim WshtRep As Worksheet = MyBook.Sheets(RepMonthlyAct)
         ' Columns 5 to 16 of row 5 hold the twelve month labels, so combo index i maps to sheet
         ' column i + 5.
         For indx As Integer = 5 To 16 Step 1
