@@ -60,11 +60,11 @@ Partial Friend Class ButtonOfMasterSheet2Event
         '高速化
         StartSpeedup()
         '年度更新処理（年度,決算,残高,伝票設定）
-        Dim e As Worksheet = MyBook.Sheets(WshtAccount)
+        Dim wsht As Worksheet = MyBook.Sheets(WshtAccount)
         UnprotectSheet(WshtAccount)
         Dim curYear, fisYear As Integer
         Dim nRows As Integer
-        With e
+        With wsht
             ' Captured before FYearStDate is overwritten. It is compared with the new year at
             ' the end to decide whether to save a copy.
             curYear = Year(FYearStDate)
@@ -116,19 +116,19 @@ Partial Friend Class ButtonOfMasterSheet2Event
         UnprotectSheet(WshtReplaceMaster)
         ' MakeReportCover above reads its lists from this sheet through GetDescription, so it
         ' must run before the sheet is cleared here.
-        e = MyBook.Sheets(WshtReplaceMaster)
-        With e
+        wsht = MyBook.Sheets(WshtReplaceMaster)
+        With wsht
             With .Cells
                 .Clear()
             End With
-            DeleteAllShapes(e, "All")
+            DeleteAllShapes(wsht, "All")
             ' A very hidden sheet cannot be unhidden from Excel's own menus, only from code.
             .Visible = XlSheetVisibility.xlSheetVeryHidden
         End With
         ProtectSheet(WshtReplaceMaster)
         'マスター読込
-        e = MyBook.Sheets(WshtNewMaster)
-        e.Activate()
+        wsht = MyBook.Sheets(WshtNewMaster)
+        wsht.Activate()
         'メニュー閉じ
         InstMenuNewM.Close() : NewMButtonEventCollection = Nothing
         '新マスターコピー（マスター登録）
@@ -144,8 +144,8 @@ Partial Friend Class ButtonOfMasterSheet2Event
         '年度報告書設定関連非表示
         HideReportSettingSheets()
         'シート調整
-        e = MyBook.Sheets(WshtAccount)
-        e.Activate()
+        wsht = MyBook.Sheets(WshtAccount)
+        wsht.Activate()
         'メニュー表示
         ShowOrHideMenuForm()
         ' Entry rows below the opening row were deleted, so a window scrolled far down may
@@ -158,7 +158,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
                 .ScrollRow = AcctSt
             End If
         End With
-        e.Dispose()
+        wsht.Dispose()
         EndSpeedup()
         ' A copy is saved only when the calendar year of the fiscal start date has changed.
         If curYear <> fisYear Then
@@ -195,8 +195,8 @@ Partial Friend Class ButtonOfMasterSheet2Event
         GetDescription(iOpCode, nameArray1, nArray1, nameArray2, nArray2, nameArray3, nArray3)
         'Xlsx更新年度報告表紙
         UnprotectSheet(RepReportCover)
-        Dim e As Worksheet = MyBook.Sheets(RepReportCover)
-        With e
+        Dim wsht As Worksheet = MyBook.Sheets(RepReportCover)
+        With wsht
             Dim curRows As Integer
             Dim upNum As String
             Dim sHead As String
@@ -504,7 +504,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             End With
         End With
         ProtectSheet(RepReportCover)
-        e.Dispose()
+        wsht.Dispose()
     End Sub
     ''' <summary>
     ''' Reads three consecutive lists from the replacement-master sheet. Each list has its count
@@ -522,8 +522,8 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Else
             iCol = 7 : iColDesc = 8
         End If
-        Dim e As Worksheet = MyBook.Sheets(WshtReplaceMaster)
-        With e
+        Dim wsht As Worksheet = MyBook.Sheets(WshtReplaceMaster)
+        With wsht
             'nameArray1
             Dim nicv, curRow1 As Integer
             curRow1 = 6
@@ -554,7 +554,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
                 nameArray3(2, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc + 3).Value
             Next nicv
         End With
-        e.Dispose()
+        wsht.Dispose()
     End Sub
     ''' <summary>
     ''' Copies the trimmed new master over the master sheet and freezes it to values, then
@@ -564,11 +564,11 @@ Partial Friend Class ButtonOfMasterSheet2Event
         '暫定マスターをコピー(マスター更新)
         UnprotectSheet(WshtNewMaster)
         TrimMaster()
-        Dim e As Worksheet = MyBook.Sheets(WshtNewMaster)
-        DeleteAllShapes(e, "All")
+        Dim wsht As Worksheet = MyBook.Sheets(WshtNewMaster)
+        DeleteAllShapes(wsht, "All")
         CopyCellsAll(WshtNewMaster, WshtMaster)
-        e = MyBook.Sheets(WshtMaster)
-        With e
+        wsht = MyBook.Sheets(WshtMaster)
+        With wsht
             ' Formulas become constants, so the master no longer recalculates from anything
             ' cleared afterwards.
             With .UsedRange
@@ -576,8 +576,8 @@ Partial Friend Class ButtonOfMasterSheet2Event
             End With
         End With
         ProtectSheet(WshtMaster)
-        e = MyBook.Sheets(WshtNewMaster)
-        With e
+        wsht = MyBook.Sheets(WshtNewMaster)
+        With wsht
             With .Cells
                 ' Every cell is locked before the sheet is protected again.
                 .Clear() : .Locked = True
@@ -585,7 +585,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             .Visible = XlSheetVisibility.xlSheetVeryHidden
         End With
         ProtectSheet(WshtNewMaster)
-        e.Dispose()
+        wsht.Dispose()
         '科目一覧表
         If Not InstFormAcct.IsDisposed Then
             InstFormAcct.Close() : InstFormAcct.Dispose()
@@ -613,11 +613,11 @@ Partial Friend Class ButtonOfMasterSheet2Event
     ''' </summary>
     Private Sub TrimMaster()
         '幅の狭い方の大きさにカットする
-        Dim e As Worksheet = MyBook.Sheets(WshtNewMaster)
+        Dim wsht As Worksheet = MyBook.Sheets(WshtNewMaster)
         Dim nCol, nLastCol, nn1, nn2, nnX, nnY As Integer
         Dim strTemp, strTemp2, str1, rep1, rep2, strFrom, strTo, colName As String
         Dim r, nRow, nRowNext, nRowC, idx As Integer
-        With e
+        With wsht
             nCol = CInt(.Range("B9").Value)
             nRow = CInt(.Range("B5").Value) + 1
             nRowC = CInt(.Cells(nRow, 1).Value)
@@ -715,7 +715,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             ' before ReplaceMaster copies it.
             .Calculate()
         End With
-        e.Dispose()
+        wsht.Dispose()
     End Sub
     ''' <summary>
     ''' The carry-forward total comes from column 14 of the opening entry row.
@@ -724,12 +724,12 @@ Partial Friend Class ButtonOfMasterSheet2Event
     ''' </summary>
     Private Sub MakeAnnualReport()
         Dim cumlFreward As Long
-        Dim e As Worksheet = MyBook.Sheets(WshtAccount)
-        With e
+        Dim wsht As Worksheet = MyBook.Sheets(WshtAccount)
+        With wsht
             '繰越金額
             cumlFreward = CLng(.Cells(AcctSt, 14).Value)
         End With
-        e.Dispose()
+        wsht.Dispose()
         '年度報告書作成
         ArrangeActMonthlyRst(cumlFreward)
         ArrangeRepMonthlyRst(cumlFreward)
@@ -746,8 +746,8 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Dim iRow, iCol As Integer
         Dim strTemp, strTemp2 As String
         CopyCellsAll(SetRepMonthlyAct, RepMonthlyAct)
-        Dim e As Worksheet = MyBook.Sheets(RepMonthlyAct)
-        With e
+        Dim wsht As Worksheet = MyBook.Sheets(RepMonthlyAct)
+        With wsht
             .Cells.Font.Name = FontName
             .Range("E3").Value = FYearStDate
             '配分繰越額
@@ -820,7 +820,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             Next iCol
         End With
         ProtectSheet(RepMonthlyAct)
-        e.Dispose()
+        wsht.Dispose()
     End Sub
     ''' <summary>
     ''' Builds RepMonthlyRst for one chosen month. In the row formulas, '+' stands for the row
@@ -836,20 +836,20 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Dim tranCumul As String = "=INDEX(" & RepMonthlyAct & "!$A$+:$P$+,,$E$3)"
         Dim tranCumF As String = "=SUM(INDEX(" & RepMonthlyAct & "!$A$+:$P$+,,5):" & "INDEX(" & RepMonthlyAct & "!$A$+:$P$+,,$E$3))"
         Dim avlfund As String
-        Dim e As Worksheet = MyBook.Sheets(RepMonthlyAct)
-        ' Read before e is pointed at RepMonthlyRst. This value becomes the default choice in
+        Dim wsht As Worksheet = MyBook.Sheets(RepMonthlyAct)
+        ' Read before wsht is pointed at RepMonthlyRst. This value becomes the default choice in
         ' D5.
-        avlfund = CStr(e.Range("E5").Value)
+        avlfund = CStr(wsht.Range("E5").Value)
 
         '年度決算　月次結果
         UnprotectSheet(RepMonthlyRst)
-        e = MyBook.Sheets(RepMonthlyRst)
-        DeleteAllShapes(e, "All")
+        wsht = MyBook.Sheets(RepMonthlyRst)
+        DeleteAllShapes(wsht, "All")
         ProtectSheet(RepMonthlyRst)
         CopyCellsAll(SetRepMonthlyRst, RepMonthlyRst)
         Dim curFUND, curMONTH, rFundCode, rMonthCode, field As String
         Dim iRow, iCol, nCount As Integer
-        With e
+        With wsht
             .Cells.Font.Name = FontName
             ' Inside each found formula, the text of N2 followed by an ampersand and a quote
             ' is replaced by a quote followed by the text of O2.
@@ -896,7 +896,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
                 .Value = avlfund
             End With
             .Columns("I:S").Clear()
-            DeleteAllShapes(e, "Special Figure 1")
+            DeleteAllShapes(wsht, "Special Figure 1")
             Dim endRow As Integer
             Dim strTemp As String
             MakeSheetFromTemplate(RepMonthlyRst, 6, endRow)
@@ -976,7 +976,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             .Visible = XlSheetVisibility.xlSheetVeryHidden
         End With
         ProtectSheet(RepMonthlyRst)
-        e.Dispose()
+        wsht.Dispose()
     End Sub
     ''' <summary>
     ''' Interim report: column D sums columns E to J of RepMonthlyAct, the first six monthly
@@ -990,14 +990,14 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Dim tranCumulF As String = "=SUM(" & RepMonthlyAct & "!$E$+:$J$+)"
         Dim incDec As String = "=D+-C+"
         UnprotectSheet(RepInterimRst)
-        Dim e As Worksheet = MyBook.Sheets(RepInterimRst)
-        DeleteAllShapes(e, "All")
+        Dim wsht As Worksheet = MyBook.Sheets(RepInterimRst)
+        DeleteAllShapes(wsht, "All")
         ProtectSheet(RepInterimRst)
         CopyCellsAll(SetRepInterimRst, RepInterimRst)
         Dim iRow, iCol, nCount As Integer
         Dim field, strTemp As String
         '中間報告（前半６ヵ月）
-        With e
+        With wsht
             Dim curFUND, rFundCode, rMonthCode As String
             .Cells.Font.Name = FontName
             rFundCode = .Range("N2").Value
@@ -1046,7 +1046,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             End With
             .Range("A1:F5").FormulaHidden = True
             .Columns("I:S").Clear()
-            DeleteAllShapes(e, "Special Figure 1")
+            DeleteAllShapes(wsht, "Special Figure 1")
             Dim endRow As Integer
             MakeSheetFromTemplate(RepInterimRst, 6, endRow)
             .Cells(RstOrg + 1, 3).Value = totalCarriedForward
@@ -1112,7 +1112,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             MyApp.PrintCommunication = True
         End With
         ProtectSheet(RepInterimRst)
-        e.Dispose()
+        wsht.Dispose()
     End Sub
     ''' <summary>
     ''' Annual report: column D points at column D of the same row on RepMonthlyAct, and column
@@ -1126,13 +1126,13 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Dim bxinb As String = "=D+-C+"
         '年度決算
         UnprotectSheet(RepAnnualRst)
-        Dim e As Worksheet = MyBook.Sheets(RepAnnualRst)
-        DeleteAllShapes(e, "All")
+        Dim wsht As Worksheet = MyBook.Sheets(RepAnnualRst)
+        DeleteAllShapes(wsht, "All")
         ProtectSheet(RepAnnualRst)
         CopyCellsAll(SetRepAnnualRst, RepAnnualRst)
         Dim iRow, iCol, nCount As Integer
         Dim field, strTemp As String
-        With e
+        With wsht
             Dim curFUND, rFundCode, rMonthCode As String
             .Cells.Font.Name = FontName
             rFundCode = .Range("N2").Value
@@ -1178,7 +1178,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             End With
             .Range("A1:F5").FormulaHidden = True
             .Columns("I:S").Clear()
-            DeleteAllShapes(e, "Special Figure 1")
+            DeleteAllShapes(wsht, "Special Figure 1")
             Dim endRow As Integer
             MakeSheetFromTemplate(RepAnnualRst, 6, endRow)
             .Cells(RstOrg + 1, 3).Value = totalCarriedForward
@@ -1243,7 +1243,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
             MyApp.PrintCommunication = True
         End With
         ProtectSheet(RepAnnualRst)
-        e.Dispose()
+        wsht.Dispose()
     End Sub
     ''' <summary>
     ''' Runs after all the report builders, which copy from these sheets. Their contents and
@@ -1291,9 +1291,9 @@ Partial Friend Class ButtonOfMasterSheet2Event
         ' Block 1 starts at row 7. The row above each block holds its entry count in column 5
         ' and the new list's count in column 7.
         startRow(0) = 7
-        Dim e As Worksheet = MyBook.Sheets(WshtReplaceMaster)
+        Dim wsht As Worksheet = MyBook.Sheets(WshtReplaceMaster)
         Dim idx, idr As Integer
-        With e
+        With wsht
             For idx = 0 To 2
                 nData(idx) = .Cells(startRow(idx) - 1, 5).Value
                 nRow = .Cells(startRow(idx) - 1, 7).Value
@@ -1369,19 +1369,19 @@ Partial Friend Class ButtonOfMasterSheet2Event
             MakeReportCover(2)
             '暫定マスター削除
             UnprotectSheet(WshtReplaceMaster)
-            ' e still refers to the replacement-master sheet from the check above, so this
+            ' wsht still refers to the replacement-master sheet from the check above, so this
             ' clears that sheet. It runs after MakeReportCover(2), which reads it.
-            With e
+            With wsht
                 With .Cells
                     .Clear()
                 End With
-                DeleteAllShapes(e, "All")
+                DeleteAllShapes(wsht, "All")
                 .Visible = XlSheetVisibility.xlSheetVeryHidden
             End With
             ProtectSheet(WshtReplaceMaster)
             'マスター読込
-            e = MyBook.Sheets(WshtNewMaster)
-            e.Activate()
+            wsht = MyBook.Sheets(WshtNewMaster)
+            wsht.Activate()
             'メニュー閉じ
             InstMenuNewM.Close() : NewMButtonEventCollection = Nothing
             '新マスターコピー（マスター登録）
@@ -1394,14 +1394,14 @@ Partial Friend Class ButtonOfMasterSheet2Event
             '年度報告書設定関連非表示
             HideReportSettingSheets()
             'シート調整
-            e = MyBook.Sheets(WshtAccount)
-            e.Activate()
+            wsht = MyBook.Sheets(WshtAccount)
+            wsht.Activate()
             'メニュー表示
             ShowOrHideMenuForm()
             EndSpeedup()
             MessageOut("マスターおよび出納帳データを更新しました。", MessageBoxButtons.OK, "Info", MessageBoxIcon.Exclamation)
         End If
-        e.Dispose()
+        wsht.Dispose()
     End Sub
     ''' <summary>
     ''' One mapping: the old code, plus the new code, account and item that replace it.
@@ -1420,8 +1420,8 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Dim replCode() As MasterConversionData
         lowerBound = LBound(cnvArray) : upperBound = UBound(cnvArray)
         ReDim replCode(AcctCur - 1)
-        Dim e As Worksheet = MyBook.Sheets(WshtAccount)
-        With e
+        Dim wsht As Worksheet = MyBook.Sheets(WshtAccount)
+        With wsht
             For idx = 0 To AcctCur - 1
                 iCode = CType(.Cells(AcctSt + idx, 19).Value, Integer)
                 For idv = lowerBound To upperBound
@@ -1439,7 +1439,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
         End With
         ' All codes are resolved before the sheet is unprotected and written.
         UnprotectSheet(WshtAccount)
-        With e
+        With wsht
             For idx = 0 To AcctCur - 1
                 ' A row whose code has no mapping keeps the record's defaults, so code 0 and
                 ' an empty account and item are written.
@@ -1448,7 +1448,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
                 .Cells(AcctSt + idx, 19).Value = replCode(idx).NewCode
             Next idx
         End With
-        e.Dispose()
+        wsht.Dispose()
         ProtectSheet(WshtAccount)
     End Sub
     ''' <summary>
@@ -1465,19 +1465,19 @@ Partial Friend Class ButtonOfMasterSheet2Event
         StartSpeedup()
         '暫定マスター削除
         UnprotectSheet(WshtReplaceMaster)
-        Dim e As Worksheet = MyBook.Sheets(WshtReplaceMaster)
-        With e
+        Dim wsht As Worksheet = MyBook.Sheets(WshtReplaceMaster)
+        With wsht
             With .Cells
                 .Clear()
             End With
-            DeleteAllShapes(e, "All")
+            DeleteAllShapes(wsht, "All")
             .Visible = XlSheetVisibility.xlSheetVeryHidden
         End With
         ProtectSheet(WshtReplaceMaster)
         'マスター読込
-        e = MyBook.Sheets(WshtNewMaster)
-        e.Activate()
-        e.Dispose()
+        wsht = MyBook.Sheets(WshtNewMaster)
+        wsht.Activate()
+        wsht.Dispose()
         '新マスターコピー（マスター登録）
         TempConvert = False
         HideReportSettingSheets()

@@ -39,18 +39,18 @@ Friend Module ReportTemplateModule
     ''' Columns D to col of every line are left empty for the caller.
     ''' </summary>
     Friend Sub MakeSheetFromTemplate(ByVal sheetName As String, ByVal col As Integer, ByRef endRow As Integer)
-        Dim e As Worksheet = MyBook.Sheets(sheetName)
+        Dim wsht As Worksheet = MyBook.Sheets(sheetName)
         SetReportLayout()
         Dim nRevenue As Integer = RedAft - RstOrg - 2
         Dim nExpenditure As Integer = EedAft - EstAft - 2
-        With e
+        With wsht
             ' The expense rows move down with the revenue rows added above them.
-            AddTemplateRows(e, TplRevenueRow, nRevenue - 1)
-            AddTemplateRows(e, TplExpenditureRow + nRevenue - 1, nExpenditure - 1)
+            AddTemplateRows(wsht, TplRevenueRow, nRevenue - 1)
+            AddTemplateRows(wsht, TplExpenditureRow + nRevenue - 1, nExpenditure - 1)
             .Range(.Cells(RstOrg + 2, 4), .Cells(RedAft - 1, col)).ClearContents()
             .Range(.Cells(EstAft + 1, 4), .Cells(EedAft - 2, col)).ClearContents()
-            WriteReportLines(e, RstOrg + 2, AccountRevenue, AcctNumRevenue)
-            WriteReportLines(e, EstAft + 1, AccountExpenditure, AcctNumExpenditure)
+            WriteReportLines(wsht, RstOrg + 2, AccountRevenue, AcctNumRevenue)
+            WriteReportLines(wsht, EstAft + 1, AccountExpenditure, AcctNumExpenditure)
             ' Both totals use SUBTOTAL, which skips the SUBTOTALs of the accounts with items.
             ' The revenue total includes the carried-forward row.
             .Cells(RedAft, 3).Formula = "=SUBTOTAL(9,C" & CStr(RstOrg + 1) & ":C" & CStr(RedAft - 1) & ")"
@@ -59,15 +59,15 @@ Friend Module ReportTemplateModule
             Dim rngUsed As Range = .UsedRange
             endRow = rngUsed.Row + rngUsed.Rows.Count - 1
         End With
-        e.Dispose()
+        wsht.Dispose()
     End Sub
 
     ''' <summary>
     ''' Adds n copies of row iRow directly below it; the rows below move down by n.
     ''' </summary>
-    Private Sub AddTemplateRows(ByVal e As Worksheet, ByVal iRow As Integer, ByVal n As Integer)
+    Private Sub AddTemplateRows(ByVal wsht As Worksheet, ByVal iRow As Integer, ByVal n As Integer)
         If n <= 0 Then Return
-        With e
+        With wsht
             Dim rngUsed As Range = .UsedRange
             Dim lastRow As Integer = rngUsed.Row + rngUsed.Rows.Count - 1
             CopyRangeTask(.Range(.Rows(iRow + 1), .Rows(lastRow)), .Rows(iRow + 1 + n))
@@ -82,8 +82,8 @@ Friend Module ReportTemplateModule
     ''' items; for one with items a header line (A = account, B = 計, C = SUBTOTAL of its item
     ''' rows), then one line per item (B = item, C = budget).
     ''' </summary>
-    Private Sub WriteReportLines(ByVal e As Worksheet, ByVal iRow As Integer, ByRef acct() As AccountData, ByVal nAcct As Integer)
-        With e
+    Private Sub WriteReportLines(ByVal wsht As Worksheet, ByVal iRow As Integer, ByRef acct() As AccountData, ByVal nAcct As Integer)
+        With wsht
             For i As Integer = 0 To nAcct - 1
                 .Cells(iRow, 1).Value = acct(i).AcctName
                 If acct(i).AcctNum = 0 Then
