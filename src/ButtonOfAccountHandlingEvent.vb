@@ -885,7 +885,7 @@ Partial Friend Class ButtonOfAccountHandlingEvent
                 .FormatConditions(.FormatConditions.Count).SetFirstPriority()
                 With .FormatConditions(1).Font
                     .Strikethrough = False
-                    .Color = RGB(ColorvbRed, ColorvbRed, ColorvbRed)
+                    .Color = RGB(255, 255, 255)
                     .TintAndShade = 0
                 End With
                 .FormatConditions(1).StopIfTrue = False
@@ -968,7 +968,7 @@ Partial Friend Class ButtonOfAccountHandlingEvent
 
             UnprotectSheet(WshtAccount)
             ' The orange fill marks the row under edit while the dialogs are open.
-            .Range(.Cells(i, 1), .Cells(i, 20)).Interior.Color = RGB(ColorvbRed, 242, 204) 'Orange
+            .Range(.Cells(i, 1), .Cells(i, 20)).Interior.Color = RGB(255, 242, 204) 'Orange
 
             Dim chkSw As Integer
             SetRowData(i, dataCur, chkSw)
@@ -1231,7 +1231,7 @@ Partial Friend Class ButtonOfAccountHandlingEvent
             End If
 
             UnprotectSheet(WshtAccount)
-            .Range(.Cells(i, 1), .Cells(i, 20)).Interior.Color = RGB(ColorvbRed, 242, 204) 'Orange
+            .Range(.Cells(i, 1), .Cells(i, 20)).Interior.Color = RGB(255, 242, 204) 'Orange
 
             If Not CheckIfBlank(.Cells(i, 8).Value) Then
                 dif = CLng(.Cells(i, 8).Value)
@@ -1324,7 +1324,7 @@ Partial Friend Class ButtonOfAccountHandlingEvent
                             .FormatConditions(.FormatConditions.Count).SetFirstPriority()
                             With .FormatConditions(1).Font
                                 .Strikethrough = False
-                                .Color = RGB(ColorvbRed, ColorvbRed, ColorvbRed)
+                                .Color = RGB(255, 255, 255)
                                 .TintAndShade = 0
                             End With
                             .FormatConditions(1).StopIfTrue = False

@@ -104,9 +104,9 @@ Partial Friend Class ButtonOfMasterSheet1Event
         Dim RowAcctExpenditure As Integer
 
         Dim totalSumBudget As Long
-        Dim totalBudgetRevenue As Long
-        Dim totalBudgetExpenditure As Long
-        Dim totalDeficiency As Long
+        Dim totalCarriedForward As Long
+        Dim totalRevenue As Long
+        Dim totalExpenditure As Long
         Dim result As Integer
         Dim iRow As Integer
         Dim ircode As Integer
@@ -122,20 +122,18 @@ Partial Friend Class ButtonOfMasterSheet1Event
 
         '新マスターのチェック
 
-        Call CheckMaster(totalBudgetRevenue, totalBudgetExpenditure, totalDeficiency, result)
+        Call CheckMaster(totalCarriedForward, totalRevenue, totalExpenditure, result)
 
-        ' CheckMaster fills its arguments by position. The carried-forward balance lands in
-        ' totalBudgetRevenue, the revenue total in totalBudgetExpenditure and the expenditure
-        ' total in totalDeficiency. For a first-time setup, the opening cash plus bank balance
-        ' replaces the carried-forward figure read from the account sheet.
+        ' For a first-time setup, the opening cash plus bank balance replaces the
+        ' carried-forward figure read from the account sheet.
         If iOpCode = 1 Then
-            totalBudgetRevenue = NewFiscalYearProperty.CFCash + NewFiscalYearProperty.CFBank
+            totalCarriedForward = NewFiscalYearProperty.CFCash + NewFiscalYearProperty.CFBank
         End If
 
         ' The balance is carried forward plus revenue minus expenditure, and it must be
         ' exactly zero. For example, 100,000 + 500,000 - 580,000 = 20,000, which is reported
         ' as 20,000 yen more income than spending.
-        totalSumBudget = totalBudgetRevenue + totalBudgetExpenditure - totalDeficiency
+        totalSumBudget = totalCarriedForward + totalRevenue - totalExpenditure
 
         ' Input errors are reported before any imbalance. The conversion sheet is built only
         ' when there are no errors and the balance is zero.
@@ -432,7 +430,7 @@ Partial Friend Class ButtonOfMasterSheet1Event
         Dim i As Integer
         Dim xx As Integer
         Dim nColCount As Integer
-        Dim ncolor As Integer
+        Dim nCode As Integer
         Dim nAcctSpecial As Integer
         Dim nErr As Integer
         Dim nix As Integer
@@ -546,13 +544,13 @@ Partial Friend Class ButtonOfMasterSheet1Event
                 ' against all later entries for a repeated code, and both cells of a repeated
                 ' pair turn pink.
                 For nix = 0 To nAcctSpecial
-                    ncolor = codeTable(0, nix)
-                    If nix >= iColCount And ncolor <= nColCount Then
+                    nCode = codeTable(0, nix)
+                    If nix >= iColCount And nCode <= nColCount Then
                         nErr = 1
                         .Cells(codeTable(1, nix), codeTable(2, nix)).Interior.Color = colorError
                     Else
                         For xx = nix + 1 To nAcctSpecial
-                            If codeTable(0, xx) = ncolor Then
+                            If codeTable(0, xx) = nCode Then
                                 nErr = 1
                                 .Cells(codeTable(1, nix), codeTable(2, nix)).Interior.Color = colorError
                                 .Cells(codeTable(1, xx), codeTable(2, xx)).Interior.Color = colorError
@@ -748,7 +746,7 @@ ProcOut:
         Dim diColumn As Integer
         Dim i As Integer
         Dim iBalanceSpecial As Integer
-        Dim wserName As String
+        Dim acctName As String
 
         wshtCurrentRep = MyBook.Sheets(RepReportCover)
         ' D2 on the cover report sheet gives the first row of the current special-account
@@ -765,10 +763,10 @@ ProcOut:
                 iBalanceSpecial += 1
                 If iOpCode = 2 Then
                     iRow = stRow + iBalanceSpecial
-                    wserName = AccountSpecial(i - 1).AcctName
+                    acctName = AccountSpecial(i - 1).AcctName
                     .Cells(iRow, 1).Value = iBalanceSpecial
                     .Cells(iRow, 2).Value = NameAcctSpecial
-                    .Cells(iRow, 3).Value = wserName
+                    .Cells(iRow, 3).Value = acctName
                     .Cells(iRow, 4).Value = AccountSpecial(i - 1).AcctCode
                     ' The new number defaults to the same position, which maps each current
                     ' account one-to-one until the user edits it.
@@ -795,10 +793,10 @@ ProcOut:
             For i = 1 To NewAcctNumSpecial
                 iRow += 1
                 iCurRow = stRow + iRow
-                wserName = NewAccountSpecial(i - 1).AcctName
+                acctName = NewAccountSpecial(i - 1).AcctName
                 .Cells(iCurRow, diColumn).Value = iRow
                 .Cells(iCurRow, diColumn + 1).Value = NameAcctSpecial
-                .Cells(iCurRow, diColumn + 2).Value = wserName
+                .Cells(iCurRow, diColumn + 2).Value = acctName
                 .Cells(iCurRow, diColumn + 3).Value = NewAccountSpecial(i - 1).AcctCode
                 ' Descriptions are copied only for positions that also exist in the current
                 ' list. For example, 3 current and 5 new accounts give descriptions to rows 1

@@ -525,34 +525,34 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Dim wsht As Worksheet = MyBook.Sheets(WshtReplaceMaster)
         With wsht
             'nameArray1
-            Dim nicv, curRow1 As Integer
+            Dim idx, curRow1 As Integer
             curRow1 = 6
             nArray1 = .Cells(curRow1, iCol).Value
             ' A count of 0 gives an empty second dimension, and the loop below does not run.
             ReDim nameArray1(2, nArray1 - 1)
-            For nicv = 1 To nArray1
-                nameArray1(0, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc).Value
-                nameArray1(1, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc + 1).Value
-                nameArray1(2, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc + 3).Value
-            Next nicv
+            For idx = 1 To nArray1
+                nameArray1(0, idx - 1) = .Cells(curRow1 + 1 + idx, iColDesc).Value
+                nameArray1(1, idx - 1) = .Cells(curRow1 + 1 + idx, iColDesc + 1).Value
+                nameArray1(2, idx - 1) = .Cells(curRow1 + 1 + idx, iColDesc + 3).Value
+            Next idx
             'nameArray2
             curRow1 = curRow1 + Math.Max(nArray1, CInt(.Cells(curRow1, 5).Value)) + 2
             nArray2 = .Cells(curRow1, iCol).Value
             ReDim nameArray2(2, nArray2 - 1)
-            For nicv = 1 To nArray2
-                nameArray2(0, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc).Value
-                nameArray2(1, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc + 1).Value
-                nameArray2(2, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc + 3).Value
-            Next nicv
+            For idx = 1 To nArray2
+                nameArray2(0, idx - 1) = .Cells(curRow1 + 1 + idx, iColDesc).Value
+                nameArray2(1, idx - 1) = .Cells(curRow1 + 1 + idx, iColDesc + 1).Value
+                nameArray2(2, idx - 1) = .Cells(curRow1 + 1 + idx, iColDesc + 3).Value
+            Next idx
             'nameArray3
             curRow1 = curRow1 + Math.Max(nArray2, CInt(.Cells(curRow1, 5).Value)) + 2
             nArray3 = .Cells(curRow1, iCol).Value
             ReDim nameArray3(2, nArray3 - 1)
-            For nicv = 1 To nArray3
-                nameArray3(0, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc).Value
-                nameArray3(1, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc + 1).Value
-                nameArray3(2, nicv - 1) = .Cells(curRow1 + 1 + nicv, iColDesc + 3).Value
-            Next nicv
+            For idx = 1 To nArray3
+                nameArray3(0, idx - 1) = .Cells(curRow1 + 1 + idx, iColDesc).Value
+                nameArray3(1, idx - 1) = .Cells(curRow1 + 1 + idx, iColDesc + 1).Value
+                nameArray3(2, idx - 1) = .Cells(curRow1 + 1 + idx, iColDesc + 3).Value
+            Next idx
         End With
         wsht.Dispose()
     End Sub
@@ -723,18 +723,18 @@ Partial Friend Class ButtonOfMasterSheet2Event
     ''' RepMonthlyAct and ArrangeRepMonthlyRst reads its E5.
     ''' </summary>
     Private Sub MakeAnnualReport()
-        Dim cumlFreward As Long
+        Dim totalCarriedForward As Long
         Dim wsht As Worksheet = MyBook.Sheets(WshtAccount)
         With wsht
             '繰越金額
-            cumlFreward = CLng(.Cells(AcctSt, 14).Value)
+            totalCarriedForward = CLng(.Cells(AcctSt, 14).Value)
         End With
         wsht.Dispose()
         '年度報告書作成
-        ArrangeActMonthlyRst(cumlFreward)
-        ArrangeRepMonthlyRst(cumlFreward)
-        ArrangeRepInterimRst(cumlFreward)
-        ArrangeRepAnnualRst(cumlFreward)
+        ArrangeActMonthlyRst(totalCarriedForward)
+        ArrangeRepMonthlyRst(totalCarriedForward)
+        ArrangeRepInterimRst(totalCarriedForward)
+        ArrangeRepAnnualRst(totalCarriedForward)
     End Sub
     ''' <summary>
     ''' Builds RepMonthlyAct from its setting sheet. Columns D to P of each result row are
@@ -1122,8 +1122,8 @@ Partial Friend Class ButtonOfMasterSheet2Event
         Dim avlfund As String
         '前処理
         '年度報告書（年度決算）完成
-        Dim boxB As String = "=" & RepMonthlyAct & "!$D$+"
-        Dim bxinb As String = "=D+-C+"
+        Dim tranAnnual As String = "=" & RepMonthlyAct & "!$D$+"
+        Dim incDec As String = "=D+-C+"
         '年度決算
         UnprotectSheet(RepAnnualRst)
         Dim wsht As Worksheet = MyBook.Sheets(RepAnnualRst)
@@ -1186,7 +1186,7 @@ Partial Friend Class ButtonOfMasterSheet2Event
                 If iRow = RstOrg + 1 Then
                     strTemp = CStr(iRow)
                     .Cells(iRow, 4).Formula = "=C6"
-                    .Cells(iRow, 5).Formula = Replace(bxinb, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    .Cells(iRow, 5).Formula = Replace(incDec, "+", strTemp, 1, -1, CompareMethod.Binary)
                 Else
                     If .Cells(iRow, 3).HasFormula Then
                         avlfund = .Cells(iRow, 3).Formula
@@ -1194,8 +1194,8 @@ Partial Friend Class ButtonOfMasterSheet2Event
                         .Cells(iRow, 5).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
                     Else
                         strTemp = CStr(iRow)
-                        .Cells(iRow, 4).Formula = Replace(boxB, "+", strTemp, 1, -1, CompareMethod.Binary)
-                        .Cells(iRow, 5).Formula = Replace(bxinb, "+", strTemp, 1, -1, CompareMethod.Binary)
+                        .Cells(iRow, 4).Formula = Replace(tranAnnual, "+", strTemp, 1, -1, CompareMethod.Binary)
+                        .Cells(iRow, 5).Formula = Replace(incDec, "+", strTemp, 1, -1, CompareMethod.Binary)
                     End If
                 End If
             Next iRow
@@ -1206,8 +1206,8 @@ Partial Friend Class ButtonOfMasterSheet2Event
                     .Cells(iRow, 5).Formula = Replace(avlfund, "C", "E", 1, -1, CompareMethod.Binary)
                 Else
                     strTemp = CStr(iRow)
-                    .Cells(iRow, 4).Formula = Replace(boxB, "+", strTemp, 1, -1, CompareMethod.Binary)
-                    .Cells(iRow, 5).Formula = Replace(bxinb, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    .Cells(iRow, 4).Formula = Replace(tranAnnual, "+", strTemp, 1, -1, CompareMethod.Binary)
+                    .Cells(iRow, 5).Formula = Replace(incDec, "+", strTemp, 1, -1, CompareMethod.Binary)
                 End If
             Next iRow
             avlfund = .Cells(DifAft, 3).Formula
