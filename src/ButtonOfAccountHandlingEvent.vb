@@ -309,7 +309,6 @@ Partial Friend Class ButtonOfAccountHandlingEvent
     End Sub
     Private Sub InitReveForm(ByRef initArray As AccountRowData)
 
-        Dim ctrlNo As Integer
         Dim caption As String
         Dim iOptNo As Integer
         Dim k As Integer
@@ -424,8 +423,7 @@ Partial Friend Class ButtonOfAccountHandlingEvent
                 ' code 5 gives 1 and reads AccountRevenue(0).
                 iOptNo = j - AcctNumSpecial + 1
                 If AccountRevenue(iOptNo - 1).AcctNum <> 0 Then
-                    ctrlNo = j
-                    ctrl = .Controls("ComboBox" & ctrlNo)
+                    ctrl = .Controls("ComboBox" & j)
                     ctrl.Select()
                     CType(ctrl, ComboBox).SelectedIndex = k0
                 End If
@@ -435,7 +433,6 @@ Partial Friend Class ButtonOfAccountHandlingEvent
     End Sub
     Private Sub InitExpeForm(ByRef initArray As AccountRowData)
 
-        Dim ctrlNo As Integer
         Dim caption As String
         Dim iOptNo As Integer
         Dim k As Integer
@@ -535,8 +532,7 @@ Partial Friend Class ButtonOfAccountHandlingEvent
                 ' AcctNumRevenue = 10, code 15 gives 1.
                 iOptNo = j - (AcctNumSpecial - 1) - AcctNumRevenue
                 If AccountExpenditure(iOptNo - 1).AcctNum <> 0 Then
-                    ctrlNo = j
-                    ctrl = .Controls("ComboBox" & ctrlNo)
+                    ctrl = .Controls("ComboBox" & j)
                     ctrl.Select()
                     CType(ctrl, ComboBox).SelectedIndex = k0
                 End If
@@ -770,7 +766,7 @@ Partial Friend Class ButtonOfAccountHandlingEvent
             RowData.ValCode = AccountSpecial(iGoTo).AcctCode
 
             j = 0
-            If iGoTo <= 2 Then
+            If iGoTo <= AcctNumBank Then
                 If IsNumeric(InstFormBank.NumTextBox.Text) Then
                     j = CInt(InstFormBank.NumTextBox.Text)
                 End If

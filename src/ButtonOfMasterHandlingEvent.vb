@@ -68,7 +68,6 @@ Friend Class ButtonOfMasterHandlingEvent
 
         If MasterExistence = 0 Then Return
 
-        Dim iWsht As Worksheet = MyBook.Sheets(WshtAccount)
         Dim aInitForm As New InitForm With {
             .StartPosition = FormStartPosition.CenterScreen
         }
@@ -99,7 +98,6 @@ Friend Class ButtonOfMasterHandlingEvent
             EndSpeedup()
         End If
         ' Reached on Cancel too, so the form is always closed and disposed.
-        iWsht.Dispose()
         aInitForm.Close()
         aInitForm.Dispose()
 
@@ -234,9 +232,8 @@ Friend Class ButtonOfMasterHandlingEvent
                     Fstr = "=IF(TRIM(" & RixCstr & ")<>""""" & ",1,0)*IF(" & "ISNUMBER(" & RixKstr & ")" & ",IF(" & RixKstr & ">0,1,0),0)"
                     .Cells(iHaRow + 1, H1 + 1).Formula = Fstr
 
-                    Dim Hi1 As String, Hr1 As String
+                    Dim Hi1 As String
                     Hi1 = Ft1 + ":" & Ft1
-                    Hr1 = aHaSt + "+"
                     ' With no filled rows the opening-balance cell is taken as is; otherwise its
                     ' column is summed from that row through count + 1 rows below.
                     Fstr = "=IF(" & HxKstr & "=" & 0 & "," & Ft1 & Ri1 & "," & "SUM(INDEX(" & Hi1 & "," & aHaSt & "+2):INDEX(" & Hi1 & "," & aHaSt & "+" & HxKstr & "+1)))"

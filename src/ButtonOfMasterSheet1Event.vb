@@ -990,24 +990,21 @@ ProcOut:
 
             '新マスター消去、非表示
 
-            Dim wshtCnvMaster As Worksheet
             Dim wshtTmp As Worksheet
 
             Call UnprotectSheet(WshtNewMaster)
 
             wshtTmp = MyBook.Sheets(WshtNewMaster)
-            wshtCnvMaster = wshtTmp
 
             With wshtTmp
                 .Cells.Clear()
-                Call DeleteAllShapes(wshtCnvMaster, "All")
+                Call DeleteAllShapes(wshtTmp, "All")
                 ' A very hidden sheet cannot be unhidden from Excel's own interface.
                 .Visible = XlSheetVisibility.xlSheetVeryHidden
             End With
 
             wshtTmp.Dispose()
             wshtTmp = Nothing
-            wshtCnvMaster = Nothing
 
             Call ProtectSheet(WshtNewMaster)
 

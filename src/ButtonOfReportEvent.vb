@@ -146,7 +146,6 @@ Partial Friend Class ButtonOfReportEvent
         Dim lng As Integer
         Dim strPath As String
         Dim strExel As String
-        Dim unktmp As Object
         Dim bRet As Boolean = True
 
         StartSpeedup()
@@ -169,7 +168,7 @@ Partial Friend Class ButtonOfReportEvent
             MyApp.PrintCommunication = False
             ' This copies MyBook's cell styles into the new book so that copied sheets keep their
             ' look. Alerts are off for the merge so that no prompt stops the run.
-            unktmp = newBook.Styles.Merge(MyBook)
+            newBook.Styles.Merge(MyBook)
             MyApp.PrintCommunication = True
             MyApp.DisplayAlerts = True
             Call MakeMonthlyReport(cVal)
@@ -390,7 +389,6 @@ Partial Friend Class ButtonOfReportEvent
         Dim lng As Integer
         Dim strPath As String
         Dim strExel As String
-        Dim unktmp As Object
         Dim bRet As Boolean = True
 
         StartSpeedup()
@@ -409,7 +407,7 @@ Partial Friend Class ButtonOfReportEvent
             MyApp.SheetsInNewWorkbook = lng
             MyApp.DisplayAlerts = False
             MyApp.PrintCommunication = False
-            unktmp = newBook.Styles.Merge(MyBook)
+            newBook.Styles.Merge(MyBook)
             MyApp.PrintCommunication = True
             MyApp.DisplayAlerts = True
             Call MakeMonthlyReport(cVal)
@@ -464,7 +462,6 @@ Partial Friend Class ButtonOfReportEvent
         Dim strPath As String
         Dim strExel As String
         Dim strRange() As String = New String(2) {}
-        Dim unktmp As Object
         Dim shpTextBox As Excel.Shape
         Dim Left As Single
         Dim Top As Single
@@ -494,7 +491,7 @@ Partial Friend Class ButtonOfReportEvent
             MyApp.SheetsInNewWorkbook = lng
             MyApp.DisplayAlerts = False
             MyApp.PrintCommunication = False
-            unktmp = newBook.Styles.Merge(MyBook)
+            newBook.Styles.Merge(MyBook)
             MyApp.PrintCommunication = True
             MyApp.DisplayAlerts = True
 
@@ -797,7 +794,6 @@ Partial Friend Class ButtonOfReportEvent
         Dim strPath As String
         Dim strExel As String
         Dim muchecked As Integer
-        Dim unktmp As Object
         Dim bRet As Boolean = True
         Dim kind2title As String
         Dim rowSheet As Integer
@@ -827,7 +823,7 @@ Partial Friend Class ButtonOfReportEvent
             MyApp.SheetsInNewWorkbook = lng
             MyApp.DisplayAlerts = False
             MyApp.PrintCommunication = False
-            unktmp = newBook.Styles.Merge(MyBook)
+            newBook.Styles.Merge(MyBook)
             MyApp.PrintCommunication = True
             MyApp.DisplayAlerts = True
 
