@@ -1,5 +1,4 @@
 Imports System.Threading
-Imports OfcCtrl = System.Windows.Forms.Control
 Imports Excel = NetOffice.ExcelApi
 Imports NetOffice.ExcelApi.Enums
 Imports NetOffice.OfficeApi.Enums
@@ -18,8 +17,8 @@ Partial Friend Class ButtonOfReportEvent
     ''' </summary>
     Dim IrcMakeBook As Integer = 0
 
-    Friend WriteOnly Property Control() As OfcCtrl
-        Set(value As OfcCtrl)
+    Friend WriteOnly Property Control() As System.Windows.Forms.Control
+        Set(value As System.Windows.Forms.Control)
             Me.MenuButton = CType(value, System.Windows.Forms.Button)
             Me.myCtrl = value
         End Set
