@@ -789,10 +789,10 @@ Partial Friend Class ButtonOfReportEvent
         Dim subkind As Integer
         Dim lng As Integer
         Dim sts As Integer
-        Dim itemMax As Integer
+        Dim itemFirstRow As Integer
         Dim strPath As String
         Dim strExel As String
-        Dim muchecked As Integer
+        Dim itemLastRow As Integer
         Dim bRet As Boolean = True
         Dim kind2title As String
         Dim rowSheet As Integer
@@ -828,41 +828,41 @@ Partial Friend Class ButtonOfReportEvent
 
             newSheet = MyBook.Sheets(RepReportCover)
             If kind = 1 Then
-                itemMax = newSheet.Range("D3").Value
-                muchecked = CInt(newSheet.Range("D4").Value) - 1
+                itemFirstRow = newSheet.Range("D3").Value
+                itemLastRow = CInt(newSheet.Range("D4").Value) - 1
                 rowSheet = 0
             Else
-                itemMax = newSheet.Range("D4").Value
-                muchecked = CInt(newSheet.Range("D5").Value) - 1
+                itemFirstRow = newSheet.Range("D4").Value
+                itemLastRow = CInt(newSheet.Range("D5").Value) - 1
                 rowSheet = 1
             End If
 
-            ' Worked example: with D3 = 10 and D4 = 16 on the cover, itemMax is 10, muchecked is
+            ' Worked example: with D3 = 10 and D4 = 16 on the cover, itemFirstRow is 10, itemLastRow is
             ' 15 and Nacct is 5. Cover rows 10 to 15 then fill entries 0 to 5. Entry 0 names the
             ' data sheet, and entries 1 to Nacct are the accounts. Expense books read D4 and D5
             ' and get one extra entry.
-            Nacct = muchecked - itemMax
+            Nacct = itemLastRow - itemFirstRow
             ReDim acctStAndEdCode(Nacct + rowSheet, 1)
             ReDim acctSorted(Nacct + rowSheet)
             With newSheet
                 For ir = 0 To Nacct
-                    acctStAndEdCode(ir, 0) = CType(.Cells(itemMax + ir, 1).Value, String)
-                    acctStAndEdCode(ir, 1) = CType(.Cells(itemMax + ir, 5).Value, String)
-                    If CheckIfBlank(.Cells(itemMax + ir, 4).Value) = True Then
+                    acctStAndEdCode(ir, 0) = CType(.Cells(itemFirstRow + ir, 1).Value, String)
+                    acctStAndEdCode(ir, 1) = CType(.Cells(itemFirstRow + ir, 5).Value, String)
+                    If CheckIfBlank(.Cells(itemFirstRow + ir, 4).Value) = True Then
                         acctSorted(ir) = 0
                     Else
-                        ' Column D holds a cover row number, and subtracting itemMax turns it into
+                        ' Column D holds a cover row number, and subtracting itemFirstRow turns it into
                         ' an entry index. Cover row 12 with D = 14 gives acctSorted(2) = 4, so
                         ' that sheet takes codes 2 to 4. A blank D gives 0, which means code 2
                         ' alone.
-                        acctSorted(ir) = CInt(.Cells(itemMax + ir, 4).Value) - itemMax
+                        acctSorted(ir) = CInt(.Cells(itemFirstRow + ir, 4).Value) - itemFirstRow
                     End If
                 Next ir
                 If kind = 2 Then
                     ' The extra expense entry comes from the cover row after the range.
                     ' SortAccountData never matches it.
-                    acctStAndEdCode(Nacct + 1, 0) = CType(.Cells(muchecked + 1, 1).Value, String)
-                    acctStAndEdCode(Nacct + 1, 1) = CType(.Cells(muchecked + 1, 5).Value, String)
+                    acctStAndEdCode(Nacct + 1, 0) = CType(.Cells(itemLastRow + 1, 1).Value, String)
+                    acctStAndEdCode(Nacct + 1, 1) = CType(.Cells(itemLastRow + 1, 5).Value, String)
                     acctSorted(Nacct + 1) = 0
                 End If
             End With
@@ -1014,7 +1014,7 @@ Partial Friend Class ButtonOfReportEvent
         Dim wkRange1 As Excel.Range
         Dim wkRange2 As Excel.Range
         Dim nameAccount As String
-        Dim saveStDot As Integer
+        Dim spacePos As Integer
 
         lng = reportBook.Sheets.Count
         sheetMain = reportBook.Sheets(lng)
@@ -1046,10 +1046,10 @@ Partial Friend Class ButtonOfReportEvent
                 Call CopyReportSheet(reportBook, sheetMain.Name, reportBook, lng, "Before")
                 sheetEach = reportBook.Sheets(lng)
                 nameAccount = Trim(acctArray(ir, 0))
-                saveStDot = InStr(nameAccount, " ")
+                spacePos = InStr(nameAccount, " ")
                 ' Only the part before the first half-width space names the sheet, so "Dues
                 ' annual" gives "Dues". Trim has already removed leading spaces.
-                If saveStDot > 1 Then nameAccount = Mid(nameAccount, 1, saveStDot - 1)
+                If spacePos > 1 Then nameAccount = Mid(nameAccount, 1, spacePos - 1)
                 With sheetEach
                     .Activate()
                     .Name = nameAccount

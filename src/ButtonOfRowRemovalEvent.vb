@@ -61,9 +61,9 @@ Class ButtonOfRowRemovalEvent
         If okAnswer = "不正はしません" Then
             SharedCommonClass.StartSpeedup()
             SharedCommonClass.UnprotectSheet(WshtAccount)
-            Dim LNoTemp, rr As Integer
+            Dim deletedCount, rr As Integer
             Dim lCur As Integer
-            LNoTemp = 0
+            deletedCount = 0
             With MyWsheet
                 ' Walks bottom-up so a deletion never shifts rows still to be visited. With AcctSt
                 ' 5 and AcctCur 4 it checks rows 8, 7, 6; row 5 is never deleted.
@@ -71,14 +71,14 @@ Class ButtonOfRowRemovalEvent
                     lCur = AcctSt + rr - 1
                     ' A negative value in column 19 marks a voided row.
                     If CLng(.Cells(lCur, 19).Value) < 0 Then
-                        LNoTemp = LNoTemp + 1
+                        deletedCount = deletedCount + 1
                         .Rows(lCur).Delete()
                     Else
                         If InStr(CStr(.Cells(lCur, 20).Value), "のデータを修正") Then .Cells(lCur, 20).Value = ""
                     End If
                 Next
                 ' AcctCur and D3 drop by the number of deleted rows.
-                AcctCur = AcctCur - LNoTemp
+                AcctCur = AcctCur - deletedCount
                 .Range("D3").Value = AcctCur
                 Dim myRange As Range
                 Dim myConditions As FormatCondition
